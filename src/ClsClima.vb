@@ -509,7 +509,7 @@ Public Class ClsClima
                 New OleDbParameter("fuso", CObj(mFusoOrario))})
             cmd.ExecuteNonQuery()
 
-            For mese = 1 To 12
+            For mese As Integer = 1 To 12
                 cmd.CommandText = "INSERT INTO datiMensili (IDloc, mese, temp, radDif, radDir, rad1, rad2, rad3, rad4, rad5, rad6, rad7, rad8, press, uRel, vVent) VALUES (@IDloc, @mese, @temp, @radDif, @radDir, @rad1, @rad2, @rad3, @rad4, @rad5, @rad6, @rad7, @rad8, @press, @uRel, @vVent)"
                 With cmd.Parameters
                     .Clear()
@@ -805,7 +805,7 @@ Public Class ClsClima
             {"Fov", (mFov, 3)},
             {"Ffin", (mFfin, 3)}
         }
-        For Each tab In struc.Keys
+        For Each tab As String In struc.Keys
             Dim maxind2 As Integer = struc(tab).Item2
             ' Inside this loop, the local F hides the summer attenuation field F.
             Dim F As Double(,,) = struc(tab).Item1
@@ -2309,7 +2309,7 @@ Public Class ClsClima
             Dim dataFinale As Date = ZenvozoStringhe.periodiRiscaldamento(mZc).Item2
 
             Dim mesiRiscaldamento = {10, 11} ' Ottobre, Novembre
-            For Each mese In mesiRiscaldamento
+            For Each mese As Integer In mesiRiscaldamento
                 ' Days are counted from the season start. A start on 15 October gives 17 days in
                 ' October and all of November. A start in November gives 0 days in October.
                 Dim inizioMese As Date = New Date(dataIniziale.Year, mese, 1)
@@ -2321,7 +2321,7 @@ Public Class ClsClima
             Next
 
             Dim mesiRegioni = {3, 4} ' Marzo, Aprile
-            For Each mese In mesiRegioni
+            For Each mese As Integer In mesiRegioni
                 ' Days are counted up to the season end. An end on 15 April gives all of March and
                 ' 15 days of April. An end on 31 March gives 0 days in April.
                 Dim inizioMese As Date = New Date(dataFinale.Year, mese, 1)

@@ -925,7 +925,7 @@ Public Class ClsFinestra
                     bSalva = f.DR
                     f = Nothing
                     If CInt(bSalva) < 0 Then Exit Sub
-                ElseIf bSalva = ZenvozoIO.Salva.Chiedi Then
+                ElseIf bSalva = ZenvozoIO.Salva.Nessuna Then
                     If MessageBox.Show(String.Format("Elemento '{0}' già presente, sovrascrivere?", Descr), "Salva", MessageBoxButtons.YesNo) = DialogResult.No Then
                         DR.Close()
                         Exit Sub
@@ -957,12 +957,12 @@ Public Class ClsFinestra
                     End Try
                 End Try
                 'Se penso di sovrascrivere senza sapere niente allora si trattava solo di imp e quindi devo chiedere
-                If bSalva = ZenvozoIO.Salva.Chiedi Then bSalva = ZenvozoIO.Salva.Sì
+                If bSalva = ZenvozoIO.Salva.Nessuna Then bSalva = ZenvozoIO.Salva.Sì
             End If
         Catch ex As Exception
             ' With a missing table the tables are created and the save goes on with ID 1.
             If ex.Message Like "*no such table*" Then CreaTab(cnn)
-            If bSalva = ZenvozoIO.Salva.Chiedi Then bSalva = ZenvozoIO.Salva.Sì
+            If bSalva = ZenvozoIO.Salva.Nessuna Then bSalva = ZenvozoIO.Salva.Sì
         End Try
         Salva(cnn, ID)
     End Sub

@@ -728,7 +728,7 @@ Public Class ClsPareteBase
                     bSalva = FS.DR
                     FS = Nothing
                     If bSalva < 0 Then Exit Sub
-                ElseIf bSalva = ZenvozoIO.Salva.Richiedi Then
+                ElseIf bSalva = ZenvozoIO.Salva.Nessuna Then
                     If MessageBox.Show(String.Format("Elemento '{0}' già presente, sovrascrivere?", Descr), "Salva", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then
                         DR.Close()
                         Exit Sub
@@ -757,7 +757,7 @@ Public Class ClsPareteBase
                 Catch
 
                 End Try
-                If bSalva = ZenvozoIO.Salva.Richiedi Then bSalva = ZenvozoIO.Salva.Sì
+                If bSalva = ZenvozoIO.Salva.Nessuna Then bSalva = ZenvozoIO.Salva.Sì
 
             End If
         Catch ex As Exception
@@ -765,7 +765,7 @@ Public Class ClsPareteBase
             If ex.Message Like "*no such table*" Then
                 CreaTab(cnn, "pareti")
             End If
-            If bSalva = ZenvozoIO.Salva.Richiedi Then bSalva = ZenvozoIO.Salva.Sì
+            If bSalva = ZenvozoIO.Salva.Nessuna Then bSalva = ZenvozoIO.Salva.Sì
         End Try
 
         '4_Salvataggio dati parete
