@@ -54,6 +54,27 @@ Public Class TestIO
 	End Sub
 
 	<Fact>
+	Sub ChiudiConnServerRiportaIlDatabaseDaTemp()
+		Ambiente.Avvia()
+		Dim cartella As String = IO.Path.Combine(Ambiente.CartellaTest, "server")
+		IO.Directory.CreateDirectory(cartella)
+		Dim temp As String = My.Computer.FileSystem.SpecialDirectories.Temp & "/zenvozoU.db"
+		IO.File.WriteAllText(temp, "copia di lavoro")
+		IO.File.WriteAllText(IO.Path.Combine(cartella, "zenvozoU.temp"), "")
+		Try
+			ZenvozoIO.percorsoDb = cartella
+			ZenvozoIO.bDatiServer = True
+			ZenvozoIO.ChiudiConnServer()
+			Assert.Equal("copia di lavoro", IO.File.ReadAllText(IO.Path.Combine(cartella, "zenvozoU.db")))
+			Assert.False(IO.File.Exists(IO.Path.Combine(cartella, "zenvozoU.temp")))
+		Finally
+			ZenvozoIO.bDatiServer = False
+			ZenvozoIO.percorsoDb = Ambiente.CartellaTest
+			IO.File.Delete(temp)
+		End Try
+	End Sub
+
+	<Fact>
 	Sub UpdateCampoAggiungeLaColonnaMancante()
 		Ambiente.Avvia()
 		Dim file As String = Ambiente.NuovoFile("campo")
