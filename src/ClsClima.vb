@@ -414,8 +414,8 @@ Public Class ClsClima
     Public Overridable Sub CalcolaDatiImport(bDato As Boolean())
         CalcLat()
         CalcLong()
-        If Not bDato(13) OrElse Not bDato(14) Then
-            CalcPressUR(bDato(13))
+        If Not bDato(12) OrElse Not bDato(13) Then
+            CalcPressUR(bDato(12))
         End If
     End Sub
 
@@ -1211,8 +1211,7 @@ Public Class ClsClima
                 Dim drIstat = cmdIstat.ExecuteReader()
                 drIstat.Read()
 
-                mSigla = drIstat.Item("sigla").ToString
-                SelSigla()
+                Sigla = drIstat.Item("sigla").ToString
                 mID = CInt(drIstat.Item("ID"))
                 SelComune()
             Catch

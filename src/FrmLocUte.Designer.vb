@@ -54,7 +54,7 @@ Partial Class FrmLocUte
         'colchk
         '
         Me.colchk.HeaderText = ""
-        Me.colchk.Name = "colchk"
+        Me.colchk.Name = "colChk"
         Me.colchk.Resizable = System.Windows.Forms.DataGridViewTriState.[True]
         Me.colchk.Width = 50
         '
