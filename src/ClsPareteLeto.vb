@@ -303,7 +303,7 @@ Public Class ClsPareteLeto
             If tmp.HasRows = False Then Exit Sub
             mArea = 0
             While tmp.Read()
-                Apri(tmp)
+                ApriOrient(tmp)
             End While
             tmp.Close()
         Catch
