@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+﻿Imports System.Data.OleDb
 Imports System.Data.SQLite
 
 Public Class ClsFinestra
@@ -451,9 +451,9 @@ Public Class ClsFinestra
             If Trasp(1).epsInt <= 0.8 Then Ialte += 1
             For i As Integer = 2 To Trasp.NrVetri
                 If i = Trasp.NrVetri Then
-                    If Trasp(1).epsEst <= 0.8 Then Ialte += 1
+                    If Trasp(i).epsEst <= 0.8 Then Ialte += 1
                 Else
-                    If Trasp(1).epsInt <= 0.8 Or Trasp(1).epsEst <= 0.8 Then Ialte += 1
+                    If Trasp(i).epsInt <= 0.8 Or Trasp(i).epsEst <= 0.8 Then Ialte += 1
                 End If
             Next
             If Trasp.NrVetri - Ialte > 1 Then

@@ -1,29 +1,105 @@
 ''' <summary>
-''' Shutter of a window. (Declaration; the window issue fills it.)
+''' Shutter of a window: its added thermal resistance DeltaR and the share of time it is closed
+''' Fshut. Stored in finOscur keyed by the window's ID.
 ''' </summary>
 Public Class ClsOscur
+	Private mDeltaR As Double
+	Private mFshut As Double
+
+	'''<summary>Resistenza termica aggiuntiva della chiusura oscurante m²K/W</summary>
 	Public Property DeltaR As Double
+		Get
+			Return mDeltaR
+		End Get
+		Set(value As Double)
+			mDeltaR = value
+		End Set
+	End Property
+
+	'''<summary>Frazione di tempo con la chiusura oscurante chiusa</summary>
 	Public Property Fshut As Double
+		Get
+			Return mFshut
+		End Get
+		Set(value As Double)
+			mFshut = value
+		End Set
+	End Property
 
 	Public Function Clone() As ClsOscur
-		Return Me
+		Return New ClsOscur With {.mDeltaR = mDeltaR, .mFshut = mFshut}
 	End Function
 
 	Public Sub Apri(cnn As OleDb.OleDbConnection, ID As Integer)
+		Apri(New OleDb.OleDbCommand("", cnn), ID)
 	End Sub
 
 	Public Sub Apri(cnn As SQLite.SQLiteConnection, ID As Integer)
+		Apri(New SQLite.SQLiteCommand("", cnn), ID)
+	End Sub
+
+	''' <summary>
+	''' A table missing from an older file leaves the shutter as it is, as ClsFinestra.ApriOrient
+	''' does.
+	''' </summary>
+	Private Sub Apri(cmd As IDbCommand, ID As Integer)
+		Dim DR As IDataReader
+		cmd.CommandText = String.Format("SELECT * FROM finOscur WHERE ID={0}", ID)
+		Try
+			DR = cmd.ExecuteReader
+		Catch
+			Try
+				cmd.CommandText = cmd.CommandText.Replace("ID", "IDfin")
+				DR = cmd.ExecuteReader
+			Catch
+				Exit Sub
+			End Try
+		End Try
+		If DR.Read Then
+			mDeltaR = CDbl(DR("deltaR"))
+			mFshut = CDbl(DR("fshut"))
+		End If
+		DR.Close()
 	End Sub
 
 	Public Sub Salva(cnn As OleDb.OleDbConnection, ID As Integer)
+		Salva(New OleDb.OleDbCommand("", cnn), ID)
 	End Sub
 
+	''' <summary>
+	''' A missing table is created and the row written again.
+	''' </summary>
 	Public Sub Salva(cnn As SQLite.SQLiteConnection, ID As Integer)
+		Try
+			Salva(New SQLite.SQLiteCommand("", cnn), ID)
+		Catch ex As Exception
+			If Not ex.Message Like "*no such table*" Then Throw
+			CreaTab(cnn)
+			Salva(New SQLite.SQLiteCommand("", cnn), ID)
+		End Try
+	End Sub
+
+	Private Sub Salva(cmd As IDbCommand, ID As Integer)
+		cmd.CommandText = "INSERT INTO finOscur (ID, deltaR, fshut) VALUES (@ID, @deltaR, @fshut)"
+		ClsTelaio.Parametro(cmd, "@ID", ID)
+		ClsTelaio.Parametro(cmd, "@deltaR", mDeltaR)
+		ClsTelaio.Parametro(cmd, "@fshut", mFshut)
+		cmd.ExecuteNonQuery()
 	End Sub
 
 	Public Sub Elimina(cnn As SQLite.SQLiteConnection, ID As Integer)
+		Dim cmd As New SQLite.SQLiteCommand("DELETE FROM finOscur WHERE ID=@ID", cnn)
+		cmd.Parameters.AddWithValue("@ID", ID)
+		Try
+			cmd.ExecuteNonQuery()
+		Catch ex As Exception
+			' A missing table is created empty, so there is nothing to delete.
+			If ex.Message Like "*no such table*" Then CreaTab(cnn) Else Throw
+		End Try
 	End Sub
 
 	Public Sub CreaTab(cnn As SQLite.SQLiteConnection)
+		Dim cmd As New SQLite.SQLiteCommand("CREATE TABLE finOscur (ID INT DEFAULT 0, deltaR DOUBLE DEFAULT 0, fshut DOUBLE DEFAULT 0)", cnn)
+		cmd.ExecuteNonQuery()
 	End Sub
 End Class
