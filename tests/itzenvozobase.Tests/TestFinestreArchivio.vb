@@ -85,7 +85,7 @@ Public Class TestFinestreArchivio
 	''' <summary>
 	''' Waits for the walls branch: the real FrmSalvaProgToArch has the buttons that set DR.
 	''' </summary>
-	<Fact(Skip:="FrmSalvaProgToArch is a declaration here: its buttons come with the walls branch")>
+	<Fact>
 	Sub SovrascritturaChiestaConFrmSalvaProgToArch()
 		Dim f = TestFinestre.Campione()
 		f.Descr = "Dialogo " & Guid.NewGuid.ToString("N")
