@@ -43,18 +43,8 @@ Public Class ClsOscur
 	''' does.
 	''' </summary>
 	Private Sub Apri(cmd As IDbCommand, ID As Integer)
-		Dim DR As IDataReader
-		cmd.CommandText = String.Format("SELECT * FROM finOscur WHERE ID={0}", ID)
-		Try
-			DR = cmd.ExecuteReader
-		Catch
-			Try
-				cmd.CommandText = cmd.CommandText.Replace("ID", "IDfin")
-				DR = cmd.ExecuteReader
-			Catch
-				Exit Sub
-			End Try
-		End Try
+		Dim DR As IDataReader = ZenvozoIO.ApriParteFin(cmd, "finOscur", ID)
+		If DR Is Nothing Then Exit Sub
 		If DR.Read Then
 			mDeltaR = CDbl(DR("deltaR"))
 			mFshut = CDbl(DR("fshut"))
@@ -81,9 +71,9 @@ Public Class ClsOscur
 
 	Private Sub Salva(cmd As IDbCommand, ID As Integer)
 		cmd.CommandText = "INSERT INTO finOscur (ID, deltaR, fshut) VALUES (@ID, @deltaR, @fshut)"
-		ClsTelaio.Parametro(cmd, "@ID", ID)
-		ClsTelaio.Parametro(cmd, "@deltaR", mDeltaR)
-		ClsTelaio.Parametro(cmd, "@fshut", mFshut)
+		ZenvozoIO.Parametro(cmd, "@ID", ID)
+		ZenvozoIO.Parametro(cmd, "@deltaR", mDeltaR)
+		ZenvozoIO.Parametro(cmd, "@fshut", mFshut)
 		cmd.ExecuteNonQuery()
 	End Sub
 

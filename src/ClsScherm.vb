@@ -101,18 +101,8 @@ Public Class ClsScherm
 	''' does.
 	''' </summary>
 	Private Sub Apri(cmd As IDbCommand, ID As Integer)
-		Dim DR As IDataReader
-		cmd.CommandText = String.Format("SELECT * FROM finScherm WHERE ID={0}", ID)
-		Try
-			DR = cmd.ExecuteReader
-		Catch
-			Try
-				cmd.CommandText = cmd.CommandText.Replace("ID", "IDfin")
-				DR = cmd.ExecuteReader
-			Catch
-				Exit Sub
-			End Try
-		End Try
+		Dim DR As IDataReader = ZenvozoIO.ApriParteFin(cmd, "finScherm", ID)
+		If DR Is Nothing Then Exit Sub
 		If DR.Read Then
 			mTipoCalc = CByte(DR("tipoCalc"))
 			mBesterna = CByte(DR("bEsterna"))
@@ -148,14 +138,14 @@ Public Class ClsScherm
 	Private Sub Salva(cmd As IDbCommand, ID As Integer)
 		cmd.CommandText = "INSERT INTO finScherm (ID, tipoCalc, bEsterna, rho, alpha, tau, fshut, fshutRif) VALUES " &
 			"(@ID, @tipoCalc, @bEsterna, @rho, @alpha, @tau, @fshut, @fshutRif)"
-		ClsTelaio.Parametro(cmd, "@ID", ID)
-		ClsTelaio.Parametro(cmd, "@tipoCalc", mTipoCalc)
-		ClsTelaio.Parametro(cmd, "@bEsterna", mBesterna)
-		ClsTelaio.Parametro(cmd, "@rho", mRho)
-		ClsTelaio.Parametro(cmd, "@alpha", mAlpha)
-		ClsTelaio.Parametro(cmd, "@tau", mTau)
-		ClsTelaio.Parametro(cmd, "@fshut", mFshut)
-		ClsTelaio.Parametro(cmd, "@fshutRif", mFshutRif)
+		ZenvozoIO.Parametro(cmd, "@ID", ID)
+		ZenvozoIO.Parametro(cmd, "@tipoCalc", mTipoCalc)
+		ZenvozoIO.Parametro(cmd, "@bEsterna", mBesterna)
+		ZenvozoIO.Parametro(cmd, "@rho", mRho)
+		ZenvozoIO.Parametro(cmd, "@alpha", mAlpha)
+		ZenvozoIO.Parametro(cmd, "@tau", mTau)
+		ZenvozoIO.Parametro(cmd, "@fshut", mFshut)
+		ZenvozoIO.Parametro(cmd, "@fshutRif", mFshutRif)
 		cmd.ExecuteNonQuery()
 	End Sub
 

@@ -80,18 +80,8 @@ Public Class ClsTelaio
 	''' missing from an older file leaves the frame as it is, as ClsFinestra.ApriOrient does.
 	''' </summary>
 	Private Sub Apri(cmd As IDbCommand, ID As Integer)
-		Dim DR As IDataReader
-		cmd.CommandText = String.Format("SELECT * FROM finTelaio WHERE ID={0}", ID)
-		Try
-			DR = cmd.ExecuteReader
-		Catch
-			Try
-				cmd.CommandText = cmd.CommandText.Replace("ID", "IDfin")
-				DR = cmd.ExecuteReader
-			Catch
-				Exit Sub
-			End Try
-		End Try
+		Dim DR As IDataReader = ZenvozoIO.ApriParteFin(cmd, "finTelaio", ID)
+		If DR Is Nothing Then Exit Sub
 		If DR.Read Then
 			mU = CDbl(DR("U"))
 			mIndMat = CByte(DR("indMat"))
@@ -119,21 +109,11 @@ Public Class ClsTelaio
 
 	Private Sub Salva(cmd As IDbCommand, ID As Integer)
 		cmd.CommandText = "INSERT INTO finTelaio (ID, U, indMat, tipoDato) VALUES (@ID, @U, @indMat, @tipoDato)"
-		Parametro(cmd, "@ID", ID)
-		Parametro(cmd, "@U", mU)
-		Parametro(cmd, "@indMat", mIndMat)
-		Parametro(cmd, "@tipoDato", mTipoDato)
+		ZenvozoIO.Parametro(cmd, "@ID", ID)
+		ZenvozoIO.Parametro(cmd, "@U", mU)
+		ZenvozoIO.Parametro(cmd, "@indMat", mIndMat)
+		ZenvozoIO.Parametro(cmd, "@tipoDato", mTipoDato)
 		cmd.ExecuteNonQuery()
-	End Sub
-
-	''' <summary>
-	''' Adds a parameter in either provider; the Jet stand-in binds them by position.
-	''' </summary>
-	Friend Shared Sub Parametro(cmd As IDbCommand, nome As String, valore As Object)
-		Dim p As IDbDataParameter = cmd.CreateParameter
-		p.ParameterName = nome
-		p.Value = valore
-		cmd.Parameters.Add(p)
 	End Sub
 
 	Public Sub Elimina(cnn As SQLite.SQLiteConnection, ID As Integer)

@@ -139,18 +139,8 @@ Public Class ClsTrasp
 	''' leaves the glazing (or its panes) as it is, as ClsFinestra.ApriOrient does.
 	''' </summary>
 	Private Sub Apri(cmd As IDbCommand, ID As Integer)
-		Dim DR As IDataReader
-		cmd.CommandText = String.Format("SELECT * FROM finTrasp WHERE ID={0}", ID)
-		Try
-			DR = cmd.ExecuteReader
-		Catch
-			Try
-				cmd.CommandText = cmd.CommandText.Replace("ID", "IDfin")
-				DR = cmd.ExecuteReader
-			Catch
-				Exit Sub
-			End Try
-		End Try
+		Dim DR As IDataReader = ZenvozoIO.ApriParteFin(cmd, "finTrasp", ID)
+		If DR Is Nothing Then Exit Sub
 		If Not DR.Read Then
 			DR.Close()
 			Exit Sub
@@ -195,18 +185,18 @@ Public Class ClsTrasp
 
 	Private Sub Salva(cmd As IDbCommand, ID As Integer)
 		cmd.CommandText = "INSERT INTO finTrasp (ID, U, g, nrVetri) VALUES (@ID, @U, @g, @nrVetri)"
-		ClsTelaio.Parametro(cmd, "@ID", ID)
-		ClsTelaio.Parametro(cmd, "@U", mU)
-		ClsTelaio.Parametro(cmd, "@g", mGgln)
-		ClsTelaio.Parametro(cmd, "@nrVetri", NrVetri)
+		ZenvozoIO.Parametro(cmd, "@ID", ID)
+		ZenvozoIO.Parametro(cmd, "@U", mU)
+		ZenvozoIO.Parametro(cmd, "@g", mGgln)
+		ZenvozoIO.Parametro(cmd, "@nrVetri", NrVetri)
 		cmd.ExecuteNonQuery()
 		cmd.CommandText = "INSERT INTO finVetri (ID, nr, epsInt, epsEst) VALUES (@ID, @nr, @epsInt, @epsEst)"
 		For i As Integer = 1 To NrVetri
 			cmd.Parameters.Clear()
-			ClsTelaio.Parametro(cmd, "@ID", ID)
-			ClsTelaio.Parametro(cmd, "@nr", i)
-			ClsTelaio.Parametro(cmd, "@epsInt", Me(i).epsInt)
-			ClsTelaio.Parametro(cmd, "@epsEst", Me(i).epsEst)
+			ZenvozoIO.Parametro(cmd, "@ID", ID)
+			ZenvozoIO.Parametro(cmd, "@nr", i)
+			ZenvozoIO.Parametro(cmd, "@epsInt", Me(i).epsInt)
+			ZenvozoIO.Parametro(cmd, "@epsEst", Me(i).epsEst)
 			cmd.ExecuteNonQuery()
 		Next
 	End Sub

@@ -599,4 +599,31 @@ Public NotInheritable Class ZenvozoIO
 		rec.Close()
 	End Sub
 
+	''' <summary>
+	''' Reader on the row of a window part's table for window ID, keyed by ID or, in older files, by
+	''' IDfin; Nothing when the file lacks the table, so the part stays as it is.
+	''' </summary>
+	Friend Shared Function ApriParteFin(cmd As IDbCommand, tabella As String, ID As Integer) As IDataReader
+		cmd.CommandText = String.Format("SELECT * FROM {0} WHERE ID={1}", tabella, ID)
+		Try
+			Return cmd.ExecuteReader
+		Catch
+			Try
+				cmd.CommandText = cmd.CommandText.Replace("ID", "IDfin")
+				Return cmd.ExecuteReader
+			Catch
+				Return Nothing
+			End Try
+		End Try
+	End Function
+	''' <summary>
+	''' Adds a parameter in either provider; the Jet stand-in binds them by position.
+	''' </summary>
+	Friend Shared Sub Parametro(cmd As IDbCommand, nome As String, valore As Object)
+		Dim p As IDbDataParameter = cmd.CreateParameter
+		p.ParameterName = nome
+		p.Value = valore
+		cmd.Parameters.Add(p)
+	End Sub
+
 End Class
