@@ -60,13 +60,7 @@ Public Class ClsOscur
 	''' A missing table is created and the row written again.
 	''' </summary>
 	Public Sub Salva(cnn As SQLite.SQLiteConnection, ID As Integer)
-		Try
-			Salva(New SQLite.SQLiteCommand("", cnn), ID)
-		Catch ex As Exception
-			If Not ex.Message Like "*no such table*" Then Throw
-			CreaTab(cnn)
-			Salva(New SQLite.SQLiteCommand("", cnn), ID)
-		End Try
+		ZenvozoIO.ConTabella(Sub() Salva(New SQLite.SQLiteCommand("", cnn), ID), Sub() CreaTab(cnn))
 	End Sub
 
 	Private Sub Salva(cmd As IDbCommand, ID As Integer)
@@ -80,12 +74,8 @@ Public Class ClsOscur
 	Public Sub Elimina(cnn As SQLite.SQLiteConnection, ID As Integer)
 		Dim cmd As New SQLite.SQLiteCommand("DELETE FROM finOscur WHERE ID=@ID", cnn)
 		cmd.Parameters.AddWithValue("@ID", ID)
-		Try
-			cmd.ExecuteNonQuery()
-		Catch ex As Exception
-			' A missing table is created empty, so there is nothing to delete.
-			If ex.Message Like "*no such table*" Then CreaTab(cnn) Else Throw
-		End Try
+		' A missing table is created empty, so there is nothing to delete.
+		ZenvozoIO.ConTabella(Sub() cmd.ExecuteNonQuery(), Sub() CreaTab(cnn), False)
 	End Sub
 
 	Public Sub CreaTab(cnn As SQLite.SQLiteConnection)

@@ -98,13 +98,7 @@ Public Class ClsTelaio
 	''' A missing table is created and the row written again.
 	''' </summary>
 	Public Sub Salva(cnn As SQLite.SQLiteConnection, ID As Integer)
-		Try
-			Salva(New SQLite.SQLiteCommand("", cnn), ID)
-		Catch ex As Exception
-			If Not ex.Message Like "*no such table*" Then Throw
-			CreaTab(cnn)
-			Salva(New SQLite.SQLiteCommand("", cnn), ID)
-		End Try
+		ZenvozoIO.ConTabella(Sub() Salva(New SQLite.SQLiteCommand("", cnn), ID), Sub() CreaTab(cnn))
 	End Sub
 
 	Private Sub Salva(cmd As IDbCommand, ID As Integer)
@@ -119,12 +113,8 @@ Public Class ClsTelaio
 	Public Sub Elimina(cnn As SQLite.SQLiteConnection, ID As Integer)
 		Dim cmd As New SQLite.SQLiteCommand("DELETE FROM finTelaio WHERE ID=@ID", cnn)
 		cmd.Parameters.AddWithValue("@ID", ID)
-		Try
-			cmd.ExecuteNonQuery()
-		Catch ex As Exception
-			' A missing table is created empty, so there is nothing to delete.
-			If ex.Message Like "*no such table*" Then CreaTab(cnn) Else Throw
-		End Try
+		' A missing table is created empty, so there is nothing to delete.
+		ZenvozoIO.ConTabella(Sub() cmd.ExecuteNonQuery(), Sub() CreaTab(cnn), False)
 	End Sub
 
 	Public Sub CreaTab(cnn As SQLite.SQLiteConnection)

@@ -174,13 +174,7 @@ Public Class ClsTrasp
 	''' Missing tables are created and the rows written again.
 	''' </summary>
 	Public Sub Salva(cnn As SQLite.SQLiteConnection, ID As Integer)
-		Try
-			Salva(New SQLite.SQLiteCommand("", cnn), ID)
-		Catch ex As Exception
-			If Not ex.Message Like "*no such table*" Then Throw
-			Elimina(cnn, ID)
-			Salva(New SQLite.SQLiteCommand("", cnn), ID)
-		End Try
+		ZenvozoIO.ConTabella(Sub() Salva(New SQLite.SQLiteCommand("", cnn), ID), Sub() Elimina(cnn, ID))
 	End Sub
 
 	Private Sub Salva(cmd As IDbCommand, ID As Integer)
@@ -209,11 +203,8 @@ Public Class ClsTrasp
 		For Each tabella As String In {"finTrasp", "finVetri"}
 			Dim cmd As New SQLite.SQLiteCommand(String.Format("DELETE FROM {0} WHERE ID=@ID", tabella), cnn)
 			cmd.Parameters.AddWithValue("@ID", ID)
-			Try
-				cmd.ExecuteNonQuery()
-			Catch ex As Exception
-				If ex.Message Like "*no such table*" Then CreaTab(cnn, tabella) Else Throw
-			End Try
+			' A missing table is created empty, so there is nothing to delete.
+			ZenvozoIO.ConTabella(Sub() cmd.ExecuteNonQuery(), Sub() CreaTab(cnn, tabella), False)
 		Next
 	End Sub
 

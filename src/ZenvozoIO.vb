@@ -617,6 +617,18 @@ Public NotInheritable Class ZenvozoIO
 		End Try
 	End Function
 	''' <summary>
+	''' Runs azione; where SQLite says its table is missing, runs crea and, with ripeti, azione once
+	''' more. Any other error goes to the caller.
+	''' </summary>
+	Friend Shared Sub ConTabella(azione As Action, crea As Action, Optional ripeti As Boolean = True)
+		Try
+			azione()
+		Catch ex As Exception When ex.Message Like "*no such table*"
+			crea()
+			If ripeti Then azione()
+		End Try
+	End Sub
+	''' <summary>
 	''' Adds a parameter in either provider; the Jet stand-in binds them by position.
 	''' </summary>
 	Friend Shared Sub Parametro(cmd As IDbCommand, nome As String, valore As Object)
