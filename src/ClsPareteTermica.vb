@@ -232,36 +232,11 @@ Public Class ClsPareteTermica
 	''' </summary>
 	Public Overrides Sub Salva(cnn As OleDb.OleDbConnection, tabella As String, tabellaMat As String, ID As Integer, IDpar As Integer)
 		MyBase.Salva(cnn, tabella, tabellaMat, ID, IDpar)
-		Dim cmd As New OleDb.OleDbCommand(String.Format("UPDATE {0} SET U=? WHERE ID=? AND IDpar=?", tabella), cnn)
-		cmd.Parameters.AddRange(New OleDb.OleDbParameter() {
-			New OleDb.OleDbParameter("@U", mU), New OleDb.OleDbParameter("@ID", ID), New OleDb.OleDbParameter("@IDpar", IDpar)})
-		Try
-			cmd.ExecuteNonQuery()
-		Catch
-			Dim cmdTemp As New OleDb.OleDbCommand(String.Format("ALTER TABLE {0} ADD U DOUBLE DEFAULT 0", tabella), cnn)
-			cmdTemp.ExecuteNonQuery()
-			cmdTemp.CommandText = String.Format("UPDATE {0} SET U=0", tabella)
-			cmdTemp.ExecuteNonQuery()
-			cmd.ExecuteNonQuery()
-		End Try
+		ZenvozoIO.UpdateCampo(cnn, tabella, "U", "DOUBLE", 0, mU, ID, "IDpar", IDpar)
 	End Sub
 
 	Public Overrides Sub Salva(cnn As SQLite.SQLiteConnection, tabella As String, tabellaMat As String, ID As Integer, IDpar As Integer)
 		MyBase.Salva(cnn, tabella, tabellaMat, ID, IDpar)
-		Dim cmd As New SQLite.SQLiteCommand(String.Format("UPDATE {0} SET U=@U WHERE ID=@ID AND IDpar=@IDpar", tabella), cnn)
-		With cmd.Parameters
-			.AddWithValue("@U", mU)
-			.AddWithValue("@ID", ID)
-			.AddWithValue("@IDpar", IDpar)
-		End With
-		Try
-			cmd.ExecuteNonQuery()
-		Catch
-			Dim cmdTemp As New SQLite.SQLiteCommand(String.Format("ALTER TABLE {0} ADD U DOUBLE DEFAULT 0", tabella), cnn)
-			cmdTemp.ExecuteNonQuery()
-			cmdTemp.CommandText = String.Format("UPDATE {0} SET U=0", tabella)
-			cmdTemp.ExecuteNonQuery()
-			cmd.ExecuteNonQuery()
-		End Try
+		ZenvozoIO.UpdateCampo(cnn, tabella, "U", "DOUBLE", 0, mU, ID, "IDpar", IDpar)
 	End Sub
 End Class
