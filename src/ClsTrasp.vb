@@ -150,7 +150,9 @@ Public Class ClsTrasp
 		Dim n As Integer = CInt(DR("nrVetri"))
 		DR.Close()
 		NrVetri = n
-		cmd.CommandText = String.Format("SELECT * FROM finVetri WHERE ID={0} ORDER BY nr", ID)
+		cmd.CommandText = "SELECT * FROM finVetri WHERE ID=@ID ORDER BY nr"
+		cmd.Parameters.Clear()
+		ZenvozoIO.Parametro(cmd, "@ID", ID)
 		Try
 			DR = cmd.ExecuteReader
 		Catch

@@ -604,12 +604,13 @@ Public NotInheritable Class ZenvozoIO
 	''' IDfin; Nothing when the file lacks the table, so the part stays as it is.
 	''' </summary>
 	Friend Shared Function ApriParteFin(cmd As IDbCommand, tabella As String, ID As Integer) As IDataReader
-		cmd.CommandText = String.Format("SELECT * FROM {0} WHERE ID={1}", tabella, ID)
+		cmd.CommandText = String.Format("SELECT * FROM {0} WHERE ID=@ID", tabella)
+		Parametro(cmd, "@ID", ID)
 		Try
 			Return cmd.ExecuteReader
 		Catch
 			Try
-				cmd.CommandText = cmd.CommandText.Replace("ID", "IDfin")
+				cmd.CommandText = cmd.CommandText.Replace("WHERE ID", "WHERE IDfin")
 				Return cmd.ExecuteReader
 			Catch
 				Return Nothing
