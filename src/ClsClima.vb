@@ -147,6 +147,8 @@ Public Class ClsClima
     Private mImsProv2 As Double 'Irradianza media invernale provincia1 [kW/day]
     Private mIrrProv1(12, 8) As Double 'Irradianza provincia1 [kW/day]
     Private mIrrProv2(12, 8) As Double 'Irradianza provincia1 [kW/day]
+    Private mIrrDiffProv1(12) As Double 'Irradianza diffusa provincia1 [kW/day]
+    Private mIrrDiffProv2(12) As Double 'Irradianza diffusa provincia2 [kW/day]
 
     Private mTmaxRif As Double 'Temperatura massima di progetto
     Protected mTmax As Double 'Temperatura massima locale
@@ -568,7 +570,7 @@ Public Class ClsClima
         End If
         dr.Close()
 
-        cmd.CommandText = String.Format("SELECT * FROM datiMensili WHERE IDloc={0} ORDER BY mese", ID)
+        cmd.CommandText = String.Format("SELECT * FROM datiMensili WHERE IDloc={0} ORDER BY mese", _ID)
         dr = cmd.ExecuteReader()
         While dr.Read()
             Dim mese As Integer = CInt(dr("mese"))
@@ -602,7 +604,7 @@ Public Class ClsClima
                 For j = 0 To 8
                     mIrr(i, j) = ZenvozoUtil.Interp(mLat, mLatProv1, mLatProv2, mIrrProv1(i, j), mIrrProv2(i, j))
                 Next
-                mIrrDiff(i) = ZenvozoUtil.Interp(mLat, mLatProv1, mLatProv2, mIrrProv1(i, 6), mIrrProv2(i, 6))
+                mIrrDiff(i) = ZenvozoUtil.Interp(mLat, mLatProv1, mLatProv2, mIrrDiffProv1(i), mIrrDiffProv2(i))
             Next
             Exit Sub
         End If
@@ -1318,6 +1320,7 @@ Public Class ClsClima
                 dr.Close()
 
                 LeggiIrr(ID, mIrrProv2)
+                mIrrDiff.CopyTo(mIrrDiffProv2, 0)
             End If
             CalcIrr()
 
@@ -1634,6 +1637,7 @@ Public Class ClsClima
             'legge le irradianze mensili divise per orientazioni
             If mIndNorma = 0 Then
                 LeggiIrr(ID, mIrrProv1)
+                mIrrDiff.CopyTo(mIrrDiffProv1, 0)
             Else
                 LeggiIrr(ID, mIrr)
             End If
@@ -2206,13 +2210,13 @@ Public Class ClsClima
     End Sub
 
     'restituisce 1 se la casa è risaldata 0 se spenta
-    'Index è da 0 a 364
+    'Index è da 1 a 365
     Public Function Brisc(Index As Integer) As Byte
         Dim i% = 0, somma% = 0
 
         While somma < Index
             i += 1
-            somma += 24 * ZenvozoUtil.GiorniMese(i)
+            somma += ZenvozoUtil.GiorniMese(i)
         End While
 
         If mRisc(i) = 0 Then

@@ -28,7 +28,7 @@ Public NotInheritable Class ZenvozoUtil
 	Public Function DataToOra(ByVal dt As Date, ByVal DataIni As Date) As Integer
 		Dim a As TimeSpan = dt - DataIni
 		Dim gg2 As Integer = a.Days
-		Return (gg2 + 365 * (dt.Year - DataIni.Year)) * 24 + dt.Hour
+		Return gg2 * 24 + dt.Hour
 	End Function
 
 	Public Shared Function ValoreMassimo(ByRef vett() As Double) As Double

@@ -114,10 +114,13 @@ Public Class TestClima
 			Dim sud = .IrradiazioneGiorno(Math.PI / 2, 0)
 			Assert.Equal(.IrrDir(1) + .IrrDiff(1), oriz(1), 6)
 			Assert.True(sud(1) > oriz(1) AndAlso sud(7) < oriz(7))
-			Assert.Equal((CByte(1), CByte(0)), (.Brisc(100), .Brisc(24 * 190)))
+			' Days 1 to 365; the season runs from 15 October to 15 April.
+			Assert.Equal(New Byte() {1, 0, 0, 1, 0}, {.Brisc(100), .Brisc(115), .Brisc(287), .Brisc(293), .Brisc(190)})
 			.Tprog = -10
 			Assert.Equal((20 - .TmeRisc) / 30, .FC, 6)
 			.IndNorma = 0
+			Assert.Equal(2.2 / 3.6, .IrrDiff(1), 6)
+			Assert.Equal(.IrrDir(1) + .IrrDiff(1), .Irr(1, 0), 6)
 			Dim copia As New ClsClima
 			copia.CopyFrom(cli)
 			Assert.Equal(0, copia.IndNorma)

@@ -21,6 +21,9 @@ Public Class TestClimaUte
 	Sub LocalitaUtenteSalvateRiaperteEdEliminateDallArchivio()
 		Ambiente.Avvia()
 		Dim cli = ZenvozoIO.Prog.Clima
+		TestClima.Luogo(cli, "MI", 1)
+		cli.ApriUte(cli.ConnCliUte, 999)
+		Assert.Equal(("Milano", 2.4), (cli.Comune, cli.Te(1)))
 		cli.ApriUte(cli.ConnCliUte, 1)
 		Assert.Equal(("Rifugio esempio", -1, "---", 2000.0, -6.5, 247.0, 0.7), (cli.Comune, cli.IndNorma, cli.Zc, cli.Alt, cli.Te(1), cli.Press(1), cli.Urel(1)))
 		Assert.Equal(0.57 + 1.15, cli.Irr(1, 0), 6)

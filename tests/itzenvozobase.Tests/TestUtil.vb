@@ -74,6 +74,7 @@ Public Class TestUtil
 		Assert.Equal(28, ZenvozoUtil.GiorniMese(2))
 		Assert.Equal(31, ZenvozoUtil.GiorniMese(13))
 		Assert.Equal(New Date(2015, 1, 1, 1, 0, 0), ZenvozoUtil.OraToData(8760))
+		Assert.Equal(79, New ZenvozoUtil().DataToOra(New Date(2016, 1, 3, 7, 0, 0), New Date(2015, 12, 31)))
 	End Sub
 
 	<Fact>
