@@ -107,6 +107,7 @@ Public Class ClsFinestra
             .Eps = Eps
             .mIndQ = mIndQ
             .mQ = mQ
+            .mFw = mFw.Clone
             .Telaio = mTelaio.Clone
             If mBopa < 2 Then
                 .Trasp = mTrasp.Clone
@@ -932,6 +933,9 @@ Public Class ClsFinestra
                     Else
                         bSalva = ZenvozoIO.Salva.Sì
                     End If
+                ElseIf bSalva = ZenvozoIO.Salva.NoTutti Then
+                    DR.Close()
+                    Exit Sub
                 End If
                 DR.Read()
                 Try

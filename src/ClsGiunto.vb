@@ -420,6 +420,9 @@ Public Class ClsGiunto
                 cmd.CommandText = String.Format("UPDATE {0} SET cat='{1}' WHERE ID={2} AND tipo=0", sTab, Replace(Me.mCat, "'", "''"), ID)
                 cmd.ExecuteNonQuery()
             End Try
+            ZenvozoIO.UpdateCampo(cnn, sTab, "R", "BYTE", 0, Me.Colore.R, ID, "tipo", 0)
+            ZenvozoIO.UpdateCampo(cnn, sTab, "G", "BYTE", 0, Me.Colore.G, ID, "tipo", 0)
+            ZenvozoIO.UpdateCampo(cnn, sTab, "B", "BYTE", 0, Me.Colore.B, ID, "tipo", 0)
         End If
     End Sub
     Sub Elimina(ByVal cnn As SQLiteConnection, ByVal ID As Integer, ByVal ti As Byte)

@@ -735,6 +735,9 @@ Public Class ClsPareteBase
                     Else
                         bSalva = ZenvozoIO.Salva.Sì
                     End If
+                ElseIf bSalva = ZenvozoIO.Salva.NoTutti Then
+                    DR.Close()
+                    Exit Sub
                 End If
                 'Ricavo IDpar
                 DR.Read()

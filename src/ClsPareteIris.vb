@@ -112,7 +112,7 @@ Public Class ClsPareteIris
         tb.AddColumn("9.9cm")
 
         Dim r As Row = tb.AddRow()
-        Dim fl As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\graf" & nrCalc & ".png"
+        Dim fl As String = System.IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, "graf" & nrCalc & ".png")
         Grafico(Nothing, 1, fl, 175, 175, 100)
         r(0).AddParagraph.Format.Alignment = ParagraphAlignment.Center
         r(0).Elements.OfType(Of Paragraph).First.AddImage(fl)

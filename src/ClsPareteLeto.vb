@@ -513,6 +513,11 @@ Public Class ClsPareteLeto
                 .ExecuteNonQuery()
             End Try
         End With
+        ' The outer surface, read back by Apri through SupEst; white means no colour chosen.
+        ZenvozoIO.UpdateCampo(cnn, tabella, "alpha", "DOUBLE", "0.6", SupEst.Alpha, ID, "IDpar", IDpar)
+        ZenvozoIO.UpdateCampo(cnn, tabella, "colR", "BYTE", 255, SupEst.Colore.R, ID, "IDpar", IDpar)
+        ZenvozoIO.UpdateCampo(cnn, tabella, "colG", "BYTE", 255, SupEst.Colore.G, ID, "IDpar", IDpar)
+        ZenvozoIO.UpdateCampo(cnn, tabella, "colB", "BYTE", 255, SupEst.Colore.B, ID, "IDpar", IDpar)
     End Sub
     Public Overrides Sub Salva(cnn As SQLite.SQLiteConnection, tabella As String, tabellaMat As String, ID As Integer, IDpar As Integer)
         MyBase.Salva(cnn, tabella, tabellaMat, ID, IDpar)
@@ -642,6 +647,11 @@ Public Class ClsPareteLeto
                 .ExecuteNonQuery()
             End Try
         End With
+        ' The outer surface, read back by Apri through SupEst; white means no colour chosen.
+        ZenvozoIO.UpdateCampo(cnn, tabella, "alpha", "DOUBLE", "0.6", SupEst.Alpha, ID, "IDpar", IDpar)
+        ZenvozoIO.UpdateCampo(cnn, tabella, "colR", "BYTE", 255, SupEst.Colore.R, ID, "IDpar", IDpar)
+        ZenvozoIO.UpdateCampo(cnn, tabella, "colG", "BYTE", 255, SupEst.Colore.G, ID, "IDpar", IDpar)
+        ZenvozoIO.UpdateCampo(cnn, tabella, "colB", "BYTE", 255, SupEst.Colore.B, ID, "IDpar", IDpar)
     End Sub
 
     ''' <summary>

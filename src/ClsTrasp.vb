@@ -15,7 +15,8 @@ Public Class ClsTrasp
 	Private mIndSpess As Byte
 	Private mIndEps As Byte
 	Private mIndGas As Byte
-	Private mVetri As New List(Of ClsVetro) From {New ClsVetro}
+	' No panes until the count is given, so a count of 1 also makes the window load its Fw.
+	Private mVetri As New List(Of ClsVetro)
 
 	Public Property Area As Double
 		Get

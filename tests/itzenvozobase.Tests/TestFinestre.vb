@@ -163,5 +163,9 @@ Public Class TestFinestre
 		Assert.Equal(0.5 * base * 0.81, f.AsolEst(1), 6)
 		f.Trasp.NrVetri = 3
 		Assert.NotEqual(0.5 * base * 0.81, f.AsolEst(1), 6)
+		' single glazing takes its own Fw rows (0.85 south in July)
+		Dim v As New ClsFinestra(cli) With {.Lw = 1.2, .Hw = 1.5, .Ff = 0.2}
+		v.Trasp.NrVetri = 1 : v.Trasp.Ggln = 0.6 : v.Nr(1) = 1
+		Assert.Equal(base * 0.85, v.Asol(1, 7), 6)
 	End Sub
 End Class

@@ -101,6 +101,13 @@ Public Class TestFinestreArchivio
 			ZenvozoIO.CaricaFinestre(grd, f.Descr)
 			Assert.Equal(caso.Item3, CDbl(grd.Rows(0).Cells(3).Value))
 		Next
+		' "No a tutti" already given: the window stays as it is, unasked.
+		f.Trasp.Ggln = 0.2
+		b = ZenvozoIO.Salva.NoTutti
+		Assert.Empty(Ambiente.ConDialoghi(Sub() f.Salva(ZenvozoIO.connUte, b), Sub(frm) frm.Close()))
+		Dim elenco = Griglia(False, 4)
+		ZenvozoIO.CaricaFinestre(elenco, f.Descr)
+		Assert.Equal(0.3, CDbl(elenco.Rows(0).Cells(3).Value))
 	End Sub
 
 	''' <summary>
@@ -220,6 +227,7 @@ Public Class TestFinestreArchivio
 		Dim U As Double = f.U
 		Dim c = f.Clone
 		Assert.Equal(U, c.U)
+		Assert.Equal(f.Asol(1, 7), c.Asol(1, 7), 9)
 		Assert.Equal(0.5, c.Scherm.Fshut)
 		Assert.Equal(30, c.Ombre.Ang(1, 1))
 		c.Trasp(2).epsEst = 0.837

@@ -29,7 +29,7 @@ Public Class TestGiunti
 	<Fact>
 	Sub PonteSalvatoInArchivioElencatoEdEliminato()
 		Ambiente.Avvia()
-		Dim p As New ClsGiunto With {.Descr = "Ponte di prova", .Cat = "W", .Psi = 0.12}
+		Dim p As New ClsGiunto With {.Descr = "Ponte di prova", .Cat = "W", .Psi = 0.12, .Colore = Color.SteelBlue}
 		p.Salva(ZenvozoIO.connUte, 900, 0, "ponti")
 		Dim grd = TestFinestreArchivio.Griglia(False, 4)
 		ZenvozoIO.CaricaPonti("W", grd, "di prova")
@@ -39,7 +39,7 @@ Public Class TestGiunti
 		Dim q As New ClsGiunto
 		q.Apri(ZenvozoIO.connUte, 900, 0, "ponti")
 		Assert.Equal(0.12, q.Psi)
-		Assert.Equal(Color.Red, q.Colore)
+		Assert.Equal(Color.SteelBlue.ToArgb, q.Colore.ToArgb)
 		p.Elimina(ZenvozoIO.connUte, 900, 0)
 		ZenvozoIO.CaricaPonti("W", grd, "di prova")
 		Assert.Equal(0, grd.Rows.Count)

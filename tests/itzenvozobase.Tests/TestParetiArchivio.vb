@@ -85,6 +85,12 @@ Public Class TestParetiArchivio
 			Assert.Equal(ZenvozoIO.Salva.SìTutti, b)
 			Assert.Equal(4L, strati())
 			Assert.Equal(2L, Scalare(cnn, "SELECT COUNT(*) FROM pareti"))
+			' After "No a tutti" a wall already there stays, unasked; a new one is still saved.
+			b = ZenvozoIO.Salva.NoTutti
+			Assert.Empty(Ambiente.ConDialoghi(Sub() Muro(descr:="A").Salva(cnn, b), clic("Sì")))
+			Assert.Equal(4L, strati())
+			Muro(descr:="C").Salva(cnn, b)
+			Assert.Equal(3L, Scalare(cnn, "SELECT COUNT(*) FROM pareti"))
 
 			' Nessuna asks with a Yes/No box.
 			b = ZenvozoIO.Salva.Nessuna

@@ -50,11 +50,16 @@ Public Class TestParetiGrafico
 		p.CalcU()
 		Dim doc As New MigraDoc.DocumentObjectModel.Document
 		Dim sec = doc.AddSection
+		Dim png = IO.Path.Combine(FileIO.SpecialDirectories.Temp, "graf1.png")
+		IO.File.Delete(png)
 		p.ScriviPar(sec, 1)
+		Assert.True(IO.File.Exists(png))
 		Dim ddl = MigraDoc.DocumentObjectModel.IO.DdlWriter.WriteToString(doc)
 		For Each testo In {"Laterizio", "Intercapedine", "kg/m³", "W/mK", "Trasmittanza [W/m²K]", p.U.ToString("0.000"),
 						   p.MassaSupInt.ToString("0.0"), p.Chi.ToString("0.0"), (p.materiali(3).Diff * 1000000).ToString("0.000")}
 			Assert.Contains(testo, ddl)
 		Next
+		' the rendered report holds the picture's PNG data
+		Assert.Contains("\pngblip", New MigraDoc.RtfRendering.RtfDocumentRenderer().RenderToString(doc, System.IO.Path.GetTempPath))
 	End Sub
 End Class

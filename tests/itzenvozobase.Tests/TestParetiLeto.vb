@@ -55,6 +55,7 @@ Public Class TestParetiLeto
 			l.AreeOrient(5) = 3
 			l.Ombre.Ang(1, 2) = 30
 			l.Ombre.L(0, 2) = 1.5
+			l.SupEst.Alpha = 0.75 : l.SupEst.Colore = Color.SteelBlue
 			l.Salva(cnn, "pareti", "paretiMat", 0, 4)
 			l.SalvaOrient(cnn, 4)
 
@@ -70,6 +71,7 @@ Public Class TestParetiLeto
 			Assert.Equal(15, r.Area)
 			Assert.Equal(30, r.Ombre.Ang(1, 2))
 			Assert.Equal(1.5, r.Ombre.L(0, 2))
+			Assert.Equal((0.75, Color.SteelBlue.ToArgb), (r.SupEst.Alpha, r.Colore.ToArgb))
 			cnn.Close()
 		Next
 	End Sub
