@@ -624,7 +624,7 @@ Public Class ClsFinestra
         Dim pendIndQ As Double = angSole / 90
         Dim ff1 As Double = 1 - 0.25 / Q * pendIndQ * pendIndQ
         If pendIndQ > 0 Then
-            ff1 += -8 * Math.Exp((5.2 + 0.7 * Q) * Math.Log(pendIndQ)) + (7 + 0.25 / Q) * Math.Exp((5.26 + 0.06 * Trasp.NrVetri + (0.73 + 0.04 * Trasp.NrVetri)) * Q * Math.Log(pendIndQ))
+            ff1 += -8 * Math.Exp((5.2 + 0.7 * Q) * Math.Log(pendIndQ)) + (7 + 0.25 / Q) * Math.Exp((5.26 + 0.06 * Trasp.NrVetri + (0.73 + 0.04 * Trasp.NrVetri) * Q) * Math.Log(pendIndQ))
         End If
         ' Large angles can drive the polynomial negative, so it is clamped to 0.
         If ff1 < 0 Then ff1 = 0
@@ -771,6 +771,8 @@ Public Class ClsFinestra
             End If
             Oscur.Apri(cnn, ID)
             Scherm.Apri(cnn, ID)
+        Else
+            DR.Close()
         End If
     End Sub
     Public Overrides Sub Apri(ByVal cnn As SQLiteConnection, ByVal ID As Integer)
@@ -802,6 +804,8 @@ Public Class ClsFinestra
             End If
             Oscur.Apri(cnn, ID)
             Scherm.Apri(cnn, ID)
+        Else
+            DR.Close()
         End If
     End Sub
     ''' <summary>
@@ -925,7 +929,7 @@ Public Class ClsFinestra
                     f.ShowDialog()
                     bSalva = f.DR
                     f = Nothing
-                    If CInt(bSalva) < 0 Then Exit Sub
+                    If CInt(bSalva) < 0 Then DR.Close() : Exit Sub
                 ElseIf bSalva = ZenvozoIO.Salva.Nessuna Then
                     If MessageBox.Show(String.Format("Elemento '{0}' già presente, sovrascrivere?", Descr), "Salva", MessageBoxButtons.YesNo) = DialogResult.No Then
                         DR.Close()
@@ -1023,6 +1027,7 @@ Public Class ClsFinestra
                 .CommandText = String.Format("UPDATE finestre SET indQ={0} WHERE ID={1}", IndQ, ID)
                 .ExecuteNonQuery()
             End Try
+            ZenvozoIO.UpdateCampo(cnn, "finestre", "Q", "DOUBLE", 1, Q, ID)
             'aggiorna tipo, opac, dimensioni... tutto in un colpo
             .CommandText = String.Format("UPDATE finestre SET tipo={0},opa={1},Lw={2},Hw={3},Lg={4},Hg={5},Hg2={6} WHERE ID={7}", Tipo, BOpa, VirgPunto(Lw.ToString), VirgPunto(Hw.ToString), VirgPunto(Lg.ToString), VirgPunto(Hg.ToString), VirgPunto(Hg2.ToString), ID)
             .ExecuteNonQuery()
@@ -1072,7 +1077,12 @@ Public Class ClsFinestra
             .AddWithValue("@Lg", Lg)
             .AddWithValue("@Hg", Hg)
             .AddWithValue("@Hg2", Hg2)
-            cmd.ExecuteNonQuery()
+            Try
+                cmd.ExecuteNonQuery()
+            Catch
+                cmdT.Rollback()
+                Throw
+            End Try
             cmdT.Commit()
             Telaio.Salva(cnn, ID)
             If BOpa < 2 Then

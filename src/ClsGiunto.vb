@@ -208,6 +208,8 @@ Public Class ClsGiunto
             DR.Read()
             Apri(DR)
             DR.Close()
+        Else
+            DR.Close()
         End If
     End Sub
     Overloads Sub Apri(ByVal cnn As SQLiteConnection, ByVal ID As Integer, ByVal ti As Byte, ByVal sTab As String)
@@ -236,6 +238,8 @@ Public Class ClsGiunto
         If DR.HasRows Then
             DR.Read()
             Apri(DR)
+            DR.Close()
+        Else
             DR.Close()
         End If
     End Sub
@@ -388,7 +392,7 @@ Public Class ClsGiunto
             With exa
                 ' A missing table is created and the INSERT is retried. Any other error is treated
                 ' as an old key column name: the column is renamed to ID and the INSERT retried.
-                ' Errors on that path are swallowed, so the row may not be written.
+                ' A failed rename is passed over; a failed retry reaches the caller.
                 If .Message Like "*no such table*" Then
                     CreaTab(cnn, sTab)
                     cmd.ExecuteNonQuery()
@@ -401,9 +405,9 @@ Public Class ClsGiunto
                         End If
                         Dim cmd2 As New SQLiteCommand(CMDText, cnn)
                         cmd2.ExecuteNonQuery()
-                        cmd.ExecuteNonQuery()
                     Catch
                     End Try
+                    cmd.ExecuteNonQuery()
                 End If
             End With
         End Try
@@ -456,9 +460,9 @@ Public Class ClsGiunto
                         End If
                         Dim cmd2 As New SQLiteCommand(CMDText, cnn)
                         cmd2.ExecuteNonQuery()
-                        cmd.ExecuteNonQuery()
                     Catch
                     End Try
+                    cmd.ExecuteNonQuery()
                 End If
             End With
         End Try

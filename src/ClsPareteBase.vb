@@ -178,6 +178,8 @@ Public Class ClsPareteBase
             If tempSpess > 0 Then mSpess = tempSpess
             If tempMassa > 0 Then mMassaSup = tempMassa
             'End rev.387
+        Else
+            DR.Close()
         End If
 
     End Sub
@@ -239,6 +241,8 @@ Public Class ClsPareteBase
             If tempSpess > 0 Then mSpess = tempSpess
             If tempMassa > 0 Then mMassaSup = tempMassa
             'End rev.387
+        Else
+            DR.Close()
         End If
 
     End Sub
@@ -727,7 +731,7 @@ Public Class ClsPareteBase
                     FS.ShowDialog()
                     bSalva = FS.DR
                     FS = Nothing
-                    If bSalva < 0 Then Exit Sub
+                    If bSalva < 0 Then DR.Close() : Exit Sub
                 ElseIf bSalva = ZenvozoIO.Salva.Nessuna Then
                     If MessageBox.Show(String.Format("Elemento '{0}' già presente, sovrascrivere?", Descr), "Salva", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then
                         DR.Close()
@@ -804,9 +808,9 @@ Public Class ClsPareteBase
         Catch
             'Rev.381
             Try
-                Dim cmdRinomina As New SQLiteCommand("ALTER TABLE pannMat RENAME pannelliMat", cnn)
+                Dim cmdRinomina As New SQLiteCommand("ALTER TABLE pannMat RENAME TO pannelliMat", cnn)
                 cmdRinomina.ExecuteNonQuery()
-                cmdRinomina.CommandText = "ALTER TABLE pannMat RENAME IDfin TO ID"
+                cmdRinomina.CommandText = "ALTER TABLE pannelliMat RENAME IDfin TO ID"
                 cmdRinomina.ExecuteNonQuery()
                 cmd.ExecuteNonQuery()
 
@@ -1041,8 +1045,10 @@ Public Class ClsPareteBase
                 End Select
 
                 ' Alpha 50 keeps the layer underneath visible through the highlight.
-                g.FillRectangle(New SolidBrush(Color.FromArgb(50, Color.LightSkyBlue)), rectEvid)
-                g.DrawRectangle(New Pen(Color.Blue, 2.5), rectEvid.X, rectEvid.Y, rectEvid.Width, rectEvid.Height)
+                Using br As New SolidBrush(Color.FromArgb(50, Color.LightSkyBlue)), pn As New Pen(Color.Blue, 2.5)
+                    g.FillRectangle(br, rectEvid)
+                    g.DrawRectangle(pn, rectEvid.X, rectEvid.Y, rectEvid.Width, rectEvid.Height)
+                End Using
 
             End If
         End If

@@ -300,7 +300,7 @@ Public Class ClsPareteLeto
         Dim cmd As New OleDb.OleDbCommand(String.Format("SELECT * FROM parOrient WHERE IDpar={0} ORDER BY orient", ID), cnn)
         Try
             tmp = cmd.ExecuteReader()
-            If tmp.HasRows = False Then Exit Sub
+            If tmp.HasRows = False Then tmp.Close() : Exit Sub
             mArea = 0
             While tmp.Read()
                 ApriOrient(tmp)

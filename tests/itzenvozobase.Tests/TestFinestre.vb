@@ -137,9 +137,10 @@ Public Class TestFinestre
 	Sub FwAZeroGradiEAdAngoloGrande()
 		Dim f = Campione()
 		Assert.Equal((0.8 * 100 + 300) / 400, f.Fw(100, 300, 0), 6)
-		' with Q 2.5 the angular polynomial goes negative at 81° and is taken as 0
+		' Q 2.5 at 81° (z 0.9), double glazing: 1 - 0.1 z² - 8 z^(5.2 + 0.7 Q) + 7.1 z^(5.38 + 0.81 Q)
 		f.IndQ = 4
-		Assert.Equal(0.8 * 100 / 400, f.Fw(100, 300, 81), 6)
+		Dim ff1 = 1 - 0.1 * 0.81 - 8 * 0.9 ^ 6.95 + 7.1 * 0.9 ^ 7.405
+		Assert.Equal((0.8 * 100 + ff1 * 300) / 400, f.Fw(100, 300, 81), 6)
 	End Sub
 
 	''' <summary>

@@ -59,6 +59,7 @@ Public Class TestFinestreArchivio
 		Assert.Single(visti)
 		Assert.Equal(ZenvozoIO.Salva.Sì, b)
 		f.Trasp.Ggln = 0.4
+		f.Q = 3
 		b = ZenvozoIO.Salva.SìTutti
 		Assert.Empty(Ambiente.ConDialoghi(Sub() f.Salva(cnn, b), Sub(frm) frm.Close()))
 		ZenvozoIO.CaricaFinestre(grd, f.Descr)
@@ -66,6 +67,8 @@ Public Class TestFinestreArchivio
 		Assert.Equal(CStr(ID), CStr(grd.Rows(0).HeaderCell.Value))
 		Assert.Equal(0.4, CDbl(grd.Rows(0).Cells(3).Value))
 		Assert.Equal(2L, Esegui(cnn, "SELECT COUNT(*) FROM finVetri WHERE ID=" & ID))
+		g.Apri(cnn, ID)
+		Assert.Equal(3, g.Q)
 
 		Dim altra = TestFinestre.Campione()
 		altra.Descr = f.Descr & " bis"
@@ -189,8 +192,13 @@ Public Class TestFinestreArchivio
 			h.Apri(s, 1)
 			Assert.Equal(0, h.Scherm.TipoCalc)
 			Assert.Equal(0.2, h.Trasp(1).epsInt)
+			' panel layers of an older archive: pannMat keyed by IDfin
+			Esegui(s, "DROP TABLE pannelliMat")
+			Esegui(s, "CREATE TABLE pannMat (IDfin INTEGER, IDpar INTEGER, nr INTEGER, descr TEXT)")
+			Esegui(s, "INSERT INTO pannMat VALUES (1, 0, 1, 'Pannello')")
 			h.Elimina(s, 1)
 			Assert.Equal(0L, Esegui(s, "SELECT COUNT(*) FROM finScherm"))
+			Assert.Equal(0L, Esegui(s, "SELECT COUNT(*) FROM pannelliMat WHERE ID=1"))
 		End Using
 	End Sub
 

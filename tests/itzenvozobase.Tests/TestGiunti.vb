@@ -59,6 +59,9 @@ Public Class TestGiunti
 			Dim q As New ClsGiunto
 			q.Apri(s, 3, 1, "finGiunti")
 			Assert.Equal((0.08, 4.6, CByte(1)), (q.Psi, q.LunghTot, q.BMiglio))
+			' a table without bMiglio: the row can't be written, and the caller is told
+			TestFinestreArchivio.Esegui(s, "CREATE TABLE vecchi (ID INTEGER, tipo BYTE, psi DOUBLE, lungh DOUBLE)")
+			Assert.ThrowsAny(Of Exception)(Sub() p.Salva(s, 3, 1, "vecchi"))
 		End Using
 		Dim cnn = Ambiente.ConnOleDb(Ambiente.NuovoFile("giuntiP"))
 		p.Salva(cnn, 3, CByte(2), "finGiunti")
