@@ -856,6 +856,7 @@ Public Class ClsClima
             Dim v As Double = CDbl(dr("F"))
             If dicVet.ContainsKey(tipo) Then dicVet(tipo).Invoke(ang, v)
         End While
+        dr.Close()
 
     End Sub
 
@@ -1210,11 +1211,12 @@ Public Class ClsClima
             ' A code not found in comuni makes the reads throw. The error is swallowed and the
             ' previous location stays.
             Try
-                Dim drIstat = cmdIstat.ExecuteReader()
-                drIstat.Read()
+                Using drIstat = cmdIstat.ExecuteReader()
+                    drIstat.Read()
 
-                Sigla = drIstat.Item("sigla").ToString
-                mID = CInt(drIstat.Item("ID"))
+                    Sigla = drIstat.Item("sigla").ToString
+                    mID = CInt(drIstat.Item("ID"))
+                End Using
                 SelComune()
             Catch
 

@@ -17,6 +17,7 @@ Public NotInheritable Class ZenvozoForm
             While DR.Read
                 .Items.Add(DR("cat").ToString + " - " + DR("descr").ToString)
             End While
+            DR.Close()
         End With
     End Sub
 
@@ -162,9 +163,13 @@ Public NotInheritable Class ZenvozoForm
 
         Else    'DB Access
             ' OLE DB binds the ? placeholders by position, so cat must be added before norma. The
-            ' parameter names are not used for matching.
+            ' parameter names are not used for matching. An empty category lists them all.
             Dim CmMat1 As New OleDbCommand("SELECT * FROM materiali WHERE cat=? AND norma=? ORDER BY ID", ZenvozoIO.conn)
-            CmMat1.Parameters.AddWithValue("@cat", If(cat, ""))
+            If String.IsNullOrEmpty(cat) Then
+                CmMat1.CommandText = CmMat1.CommandText.Replace("cat=? AND ", "")
+            Else
+                CmMat1.Parameters.AddWithValue("@cat", cat)
+            End If
             CmMat1.Parameters.AddWithValue("@norma", If(provDato, ""))
 
             Dim DRMat1 As OleDbDataReader

@@ -140,8 +140,8 @@ Public NotInheritable Class ZenvozoIO
 	''' <summary>
 	''' If the user database cannot be opened where it lives, it is moved into the local Temp folder
 	''' and opened there. A zenvozoU.temp copy left beside it marks it as taken, and
-	''' ChiudiConnServer later copies it back. A .temp file with no .db next to it means another
-	''' instance holds the database, so this instance stops.
+	''' ChiudiConnServer later copies it back; without that marker it stays, unopened. A .temp file
+	''' with no .db next to it means another instance holds the database, so this instance stops.
 	''' </summary>
 	Public Shared Sub ApriConnUte()
 		If Not My.Computer.FileSystem.FileExists(ZenvozoIO.percorsoDb & "\zenvozoU.db") Then
@@ -185,6 +185,8 @@ Public NotInheritable Class ZenvozoIO
 												 ZenvozoIO.percorsoDb & "\zenvozoU.temp")
 				Catch ex As Exception
 					MessageBox.Show("apri connUte 3 " & ex.Message)
+					' With no marker the database is not moved: another instance would take a new one.
+					If Not My.Computer.FileSystem.FileExists(ZenvozoIO.percorsoDb & "\zenvozoU.temp") Then bDatiServer = False : Return
 				End Try
 				' After the move the database is no longer in the shared folder. Only
 				' ChiudiConnServer puts it back.
@@ -340,8 +342,7 @@ Public NotInheritable Class ZenvozoIO
 			Dim rec As SQLite.SQLiteDataReader = com.ExecuteReader
 			Do While rec.Read
 				Try
-					' A value that cannot be converted, such as DBNull, ends the whole loop, so
-					' later rows are not copied.
+					' A value that cannot be converted, such as DBNull, skips its row only.
 					Dim sval As Double = CDbl(rec.Item(colOrig))
 					If sval > 0 Then
 						Dim IDtabVal As Integer = CInt(rec.Item(IDtab))
@@ -351,7 +352,7 @@ Public NotInheritable Class ZenvozoIO
 						com1.ExecuteNonQuery()
 					End If
 				Catch
-					Exit Do
+					Continue Do
 				End Try
 			Loop
 			rec.Close()
@@ -545,6 +546,7 @@ Public NotInheritable Class ZenvozoIO
 				rec("g") Is DBNull.Value, 0, rec("g")))
 			Loop
 		End With
+		rec.Close()
 		grd.CurrentCell = Nothing
 		grd.ClearSelection()
 	End Sub

@@ -89,13 +89,13 @@ Public Class TestIO
 	End Sub
 
 	<Fact>
-	Sub CopiaColonnaSiFermaAlPrimoValoreNonNumerico()
+	Sub CopiaColonnaSaltaIValoriNonNumerici()
 		Ambiente.Avvia()
 		Using cnn = New SQLite.SQLiteConnection("Data Source=" & Ambiente.NuovoFile("copia")).OpenAndReturn()
 			Esegui(cnn, "CREATE TABLE t (ID INTEGER, a DOUBLE, b DOUBLE DEFAULT 0)",
 				   "INSERT INTO t (ID, a) VALUES (1, 2.5), (2, 0), (3, NULL), (4, 4)")
 			ZenvozoIO.CopiaColonna(cnn, "t", "ID", "a", "b")
-			Assert.Equal({"2.5", "0", "0", "0"}, Valori(cnn, "SELECT b FROM t ORDER BY ID"))
+			Assert.Equal({"2.5", "0", "0", "4"}, Valori(cnn, "SELECT b FROM t ORDER BY ID"))
 		End Using
 	End Sub
 
@@ -129,6 +129,9 @@ Public Class TestIO
 		Assert.False(grd.Columns("colRho").Visible)
 		Dim r = grd.Rows(0)
 		Assert.Equal(CDbl(r.Cells("colSpess").Value) / CDbl(r.Cells("colLambda").Value), CDbl(r.Cells("colR").Value), 3)
+		' no category ("Tutti"): every category of the norm
+		ZenvozoForm.CaricaMat(grd, lbl, btn, "", "", "UNI10351", 0, 50)
+		Assert.Equal("Elementi 1-32 di 32", lbl.Text)
 		ZenvozoForm.CaricaMat(grd, lbl, btn, "", "", "", 0, 50)
 		Assert.Equal(0, grd.Rows.Count)
 	End Sub
