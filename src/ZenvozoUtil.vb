@@ -374,12 +374,12 @@ Public NotInheritable Class ZenvozoUtil
 	End Function
 
 	Public Shared Function Media(ByVal lst As List(Of Double)) As Double
-		' 1. Gestione casi limite
+		' Gestione casi limite
 		If lst Is Nothing OrElse lst.Count = 0 Then
 			Return 0
 		End If
 
-		' 2. Calcolo della media
+		' Calcolo della media
 		Return lst.Average()
 	End Function
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Windows: U from their parts, solar factors and gains, archives (issue 5).
+''' Windows: U from their parts, solar factors and gains, archives.
 ''' </summary>
 Public Class TestFinestre
 	''' <summary>
@@ -44,7 +44,7 @@ Public Class TestFinestre
 
 	''' <summary>
 	''' Psi of the glass edge (EN ISO 10077-1 table): panes, low-e faces towards a cavity, frame
-	''' material and BMiglio. The coated face of the last pane was read from pane 1 (GAPS §5).
+	''' material and BMiglio. The coated face of the last pane is read from that pane.
 	''' </summary>
 	<Fact>
 	Sub PsiDelGiuntoDaVetriRivestimentiETelaio()

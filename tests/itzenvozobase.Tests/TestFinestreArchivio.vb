@@ -86,7 +86,7 @@ Public Class TestFinestreArchivio
 	End Sub
 
 	''' <summary>
-	''' Waits for the walls branch: the real FrmSalvaProgToArch has the buttons that set DR.
+	''' The overwrite question goes through FrmSalvaProgToArch, whose buttons set DR.
 	''' </summary>
 	<Fact>
 	Sub SovrascritturaChiestaConFrmSalvaProgToArch()
