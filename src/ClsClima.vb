@@ -499,16 +499,16 @@ Public Class ClsClima
         Try
             cmd.CommandText = "INSERT INTO localita (IDloc, nome, latGr, latMin, latSec, longGr, longMin, longSec, alt, fuso) VALUES (@IDloc, @nome, @latGr, @latMin, @latSec, @longGr, @longMin, @longSec, @alt, @fuso)"
             cmd.Parameters.AddRange(New OleDbParameter() {
-                New OleDbParameter("IDloc", CObj(ID)),
-                New OleDbParameter("nome", CObj(mComune)),
-                New OleDbParameter("latGr", CObj(mLatGr)),
-                New OleDbParameter("latMin", CObj(mLatMin)),
-                New OleDbParameter("latSec", CObj(mLatSec)),
-                New OleDbParameter("longGr", CObj(mLongGr)),
-                New OleDbParameter("longMin", CObj(mLongMin)),
-                New OleDbParameter("longSec", CObj(mLongSec)),
-                New OleDbParameter("alt", CObj(mAlt)),
-                New OleDbParameter("fuso", CObj(mFusoOrario))})
+                New OleDbParameter("IDloc", ID),
+                New OleDbParameter("nome", mComune),
+                New OleDbParameter("latGr", mLatGr),
+                New OleDbParameter("latMin", mLatMin),
+                New OleDbParameter("latSec", mLatSec),
+                New OleDbParameter("longGr", mLongGr),
+                New OleDbParameter("longMin", mLongMin),
+                New OleDbParameter("longSec", mLongSec),
+                New OleDbParameter("alt", mAlt),
+                New OleDbParameter("fuso", mFusoOrario)})
             cmd.ExecuteNonQuery()
 
             For mese As Integer = 1 To 12

@@ -199,7 +199,7 @@ Public Class ClsFinestra
         Get
             ' Sum over the nine orientations. Area 1.8 with 2 windows in one orientation and 1 in
             ' another gives 5.4.
-            Return Enumerable.Sum(Enumerable.Range(0, 9), Function(i) Area * Nr(i))
+            Return Enumerable.Range(0, 9).Sum(Function(i) Area * Nr(i))
         End Get
     End Property
     '''<summary>Numero di finestre in orientamento 0-northern 1-nord-est...</summary>

@@ -153,7 +153,7 @@ Public Class ClsGiunto
             RaiseEvent GetLunghTot()
             ' Adds Lungh(i)*Perc(i) over all nine slots. Example: Lungh(2)=4, Perc(2)=0.5 and all
             ' other lengths 0 gives 2.
-            Dim Somma = Enumerable.Sum(Enumerable.Range(0, 9), Function(i) Lungh(i) * Perc(i))
+            Dim Somma = Enumerable.Range(0, 9).Sum(Function(i) Lungh(i) * Perc(i))
             ' Convert.ToByte(True) is 1, so when the weighted sum is positive it replaces the
             ' stored total, and otherwise the stored total is kept. Example: mLunghTot=10 and
             ' Somma=6 gives 10-1*(10-6)=6; Somma=0 gives 10.

@@ -1,5 +1,5 @@
-Option Strict OFF
-Option Explicit ON
+Option Strict Off
+Option Explicit On
 
 Imports System.Collections.ObjectModel
 
@@ -59,7 +59,7 @@ Public Class ClsPareteLeto
     Property Colore As System.Drawing.Color
         Get
             If SupEst.Colore.R = 255 And SupEst.Colore.G = 255 And SupEst.Colore.B = 255 Then
-                If mOrient <= 0 Then SupEst.Colore = it.zenvozo.base.ZenvozoGraf.Colore("CLS") Else SupEst.Colore = it.zenvozo.base.ZenvozoGraf.Colore("MUR")
+                If mOrient <= 0 Then SupEst.Colore = ZenvozoGraf.Colore("CLS") Else SupEst.Colore = ZenvozoGraf.Colore("MUR")
             End If
             Colore = SupEst.Colore
         End Get
@@ -94,7 +94,7 @@ Public Class ClsPareteLeto
 
     End Function
 
-    Public Sub New(ByRef cli As it.zenvozo.base.ClsClima)
+    Public Sub New(ByRef cli As ClsClima)
         MyBase.New()
         Clima = cli
         ' ClsOmbre receives Clima, so Clima is assigned first.

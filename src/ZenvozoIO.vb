@@ -429,7 +429,7 @@ Public NotInheritable Class ZenvozoIO
 		If nr > iIni + nRec _
 				Then
 			btnSucc.Enabled = True
-			lblNrElem.Text = CStr(String.Format("Elementi {0}-{1} di {2}", iIni + 1, iIni + nRec, nr))
+			lblNrElem.Text = String.Format("Elementi {0}-{1} di {2}", iIni + 1, iIni + nRec, nr)
 		Else
 			btnSucc.Enabled = False
 			lblNrElem.Text = String.Format("Elementi {0}-{1} di {2}", iIni + 1, nr, nr)
@@ -489,8 +489,8 @@ Public NotInheritable Class ZenvozoIO
 			Do While rec.Read AndAlso bOrient >= 0
 				If n >= iIni And n < iIni + nRec Then
 					.Rows.Add()
-					.Rows(.RowCount - 1).HeaderCell.Value = CStr(rec("IDpar").ToString)
-					.Rows(.RowCount - 1).Cells("descr").Value = CStr(rec("descr").ToString)
+					.Rows(.RowCount - 1).HeaderCell.Value = rec("IDpar").ToString
+					.Rows(.RowCount - 1).Cells("descr").Value = rec("descr").ToString
 					.Rows(.RowCount - 1).Cells("spess").Value = CDbl(rec("spess"))
 					.Rows(.RowCount - 1).Cells("massaSup").Value = CDbl(rec("massaSup"))
 					.Rows(.RowCount - 1).Cells("U").Value = CDbl(rec("U"))

@@ -21,7 +21,7 @@ Public NotInheritable Class ZenvozoRtfRep
         Dim column As Column
         _table2 = New Table
         _table2.Borders.Width = 1
-        _table2.Rows.VerticalAlignment = MigraDoc.DocumentObjectModel.Tables.VerticalAlignment.Center
+        _table2.Rows.VerticalAlignment = VerticalAlignment.Center
         ' The two column widths total 17 cm.
         column = _table2.AddColumn("5.5cm")
         column.Shading.Color = lightGray

@@ -97,7 +97,7 @@ Public NotInheritable Class ZenvozoStringhe
 							  ' never counts as a duplicate.
 							  Return collection.Any(Function(el)
 														' Se l'elemento ha una proprietà 'Descr', usala per il confronto
-														Dim t As PropertyInfo = el.[GetType]().GetProperty("Descr")
+														Dim t As PropertyInfo = el.GetType().GetProperty("Descr")
 														If t IsNot Nothing Then
 															Return n.Equals(CStr(t.GetValue(el)))
 														Else
