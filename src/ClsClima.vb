@@ -1516,10 +1516,6 @@ Public Class ClsClima
             ' Ratio of beam irradiation on the surface to beam irradiation on the horizontal.
             FV = Wevo / Wtot
 
-            inter = (1 - Me.mIrrDiff(i) / (mIrrDiff(i) + mIrrDir(i))) * FV + (1 + Math.Cos(beta)) * mIrrDiff(i) / (2 * (mIrrDiff(i) + mIrrDir(i))) + mAlbedo * (1 - Math.Cos(beta)) / 2
-
-            irrGiorno(i) = inter * (mIrrDiff(i) + mIrrDir(i))
-
             ' Sum of three parts: beam scaled by FV, isotropic diffuse with sky view (1 + cos
             ' β)/2, and ground reflection of the global value with view (1 - cos β)/2. With albedo
             ' 0.2, a vertical surface gets half the diffuse plus 0.1 of the global.

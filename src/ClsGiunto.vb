@@ -296,16 +296,13 @@ Public Class ClsGiunto
         End Try
     End Sub
     Public Overloads Sub Salva(ByVal cnn As OleDbConnection, ByVal IDzona As Integer, ByVal IDstrutt As Integer, ByVal i As Integer, ByVal j As Integer, ByVal ti As Byte)
-        Dim cmd2 As OleDbCommand
         Dim perc As Double
         Dim cmd As New OleDbCommand("", cnn)
 
         cmd.CommandText = String.Format("INSERT INTO grafPonti (IDzona, IDstrutt, i, j, bTipo, cat, descr) VALUES ({0},{1},{2},{3},{4},'{5}','{6}')", IDzona, IDstrutt, i, j, ti, Replace(mCat, "'", "''"), Replace(Descr, "'", "''"))
-        ' cmd2 is the same object as cmd, so changing its text reuses the connection.
-        cmd2 = cmd
         ' If the INSERT fails, the UPDATEs below still run against any row matching the same keys.
         Try
-            cmd2.ExecuteNonQuery()
+            cmd.ExecuteNonQuery()
         Catch
         End Try
 
@@ -318,10 +315,10 @@ Public Class ClsGiunto
                 Exit For
             End If
         Next
-        cmd2.CommandText = String.Format("UPDATE grafPonti SET psi={0}, perc={1} WHERE IDzona={2} AND IDstrutt={3} AND i={4} AND j={5} AND bTipo={6}", ZenvozoUtil.VirgPunto(Me.Psi.ToString), ZenvozoUtil.VirgPunto(perc.ToString), IDzona, IDstrutt, i, j, ti)
-        cmd2.ExecuteNonQuery()
-        cmd2.CommandText = String.Format("UPDATE grafPonti SET R={0}, G={1}, B={2} WHERE IDzona={3} AND IDstrutt={4} AND i={5} AND j={6} AND bTipo={7}", Colore.R, Colore.G, Colore.B, IDzona, IDstrutt, i, j, ti)
-        cmd2.ExecuteNonQuery()
+        cmd.CommandText = String.Format("UPDATE grafPonti SET psi={0}, perc={1} WHERE IDzona={2} AND IDstrutt={3} AND i={4} AND j={5} AND bTipo={6}", ZenvozoUtil.VirgPunto(Me.Psi.ToString), ZenvozoUtil.VirgPunto(perc.ToString), IDzona, IDstrutt, i, j, ti)
+        cmd.ExecuteNonQuery()
+        cmd.CommandText = String.Format("UPDATE grafPonti SET R={0}, G={1}, B={2} WHERE IDzona={3} AND IDstrutt={4} AND i={5} AND j={6} AND bTipo={7}", Colore.R, Colore.G, Colore.B, IDzona, IDstrutt, i, j, ti)
+        cmd.ExecuteNonQuery()
     End Sub
     Public Overrides Sub Salva(cnn As OleDbConnection, IDzona As Integer, IDstrutt As Integer, IDpon As Integer, IDprog As Integer)
         Dim cmd As New OleDbCommand("INSERT INTO ponProg (IDzona, IDstrutt, IDpon, IDprog, lungh) VALUES (@IDzona, @IDstrutt, @IDpon, @IDprog, @lungh)", cnn)
@@ -336,47 +333,45 @@ Public Class ClsGiunto
     End Sub
     Overloads Sub Salva(ByVal cnn As OleDbConnection, ByVal ID As Integer, ByVal ti As Byte, ByVal sTab As String)
         Dim cmd As New OleDbCommand("", cnn)
-        Dim cmd2 As OleDbCommand
         ' Stores the derived LunghTot, not mLunghTot. Apri later loads it back into mLunghTot.
         ' Reading Psi and LunghTot here can raise GetPsi and GetLunghTot.
         cmd.CommandText = String.Format("INSERT INTO {0} (ID, tipo, psi, lungh, bMiglio) VALUES ({1},{2},{3},{4},{5})", sTab, ID, ti, ZenvozoUtil.VirgPunto(Me.Psi.ToString), ZenvozoUtil.VirgPunto(Me.LunghTot.ToString), BMiglio)
-        cmd2 = cmd
         Try
-            cmd2.ExecuteNonQuery()
+            cmd.ExecuteNonQuery()
         Catch ex As Exception
             ' Any INSERT error is taken as a missing table. If the table already exists, CreaTab
             ' throws and the row is not saved.
             CreaTab(cnn, sTab)
-            cmd2.ExecuteNonQuery()
+            cmd.ExecuteNonQuery()
         End Try
 
         ' Description, category and colour are written only for tipo 0 rows.
         If ti = 0 Then
-            cmd2.CommandText = String.Format("UPDATE {0} SET descr='{1}' WHERE ID={2} AND tipo=0", sTab, ZenvozoUtil.Apo2(Me.Descr), ID)
-            cmd2.ExecuteNonQuery()
+            cmd.CommandText = String.Format("UPDATE {0} SET descr='{1}' WHERE ID={2} AND tipo=0", sTab, ZenvozoUtil.Apo2(Me.Descr), ID)
+            cmd.ExecuteNonQuery()
             Try
-                cmd2.CommandText = String.Format("UPDATE {0} SET cat='{1}' WHERE ID={2} AND tipo=0", sTab, Replace(Me.mCat, "'", "''"), ID)
-                cmd2.ExecuteNonQuery()
+                cmd.CommandText = String.Format("UPDATE {0} SET cat='{1}' WHERE ID={2} AND tipo=0", sTab, Replace(Me.mCat, "'", "''"), ID)
+                cmd.ExecuteNonQuery()
             Catch
                 ' Tables without a cat column get one added, and the update is then repeated.
-                cmd2.CommandText = String.Format("ALTER TABLE {0} ADD cat TEXT", sTab)
-                cmd2.ExecuteNonQuery()
-                cmd2.CommandText = String.Format("UPDATE {0} SET cat='{1}' WHERE ID={2} AND tipo=0", sTab, Replace(Me.mCat, "'", "''"), ID)
-                cmd2.ExecuteNonQuery()
+                cmd.CommandText = String.Format("ALTER TABLE {0} ADD cat TEXT", sTab)
+                cmd.ExecuteNonQuery()
+                cmd.CommandText = String.Format("UPDATE {0} SET cat='{1}' WHERE ID={2} AND tipo=0", sTab, Replace(Me.mCat, "'", "''"), ID)
+                cmd.ExecuteNonQuery()
             End Try
             Try
-                cmd2.CommandText = String.Format("UPDATE {0} SET R={1}, G={2}, B={3} WHERE ID={4} AND tipo=0", sTab, Me.Colore.R, Me.Colore.G, Me.Colore.B, ID)
-                cmd2.ExecuteNonQuery()
+                cmd.CommandText = String.Format("UPDATE {0} SET R={1}, G={2}, B={3} WHERE ID={4} AND tipo=0", sTab, Me.Colore.R, Me.Colore.G, Me.Colore.B, ID)
+                cmd.ExecuteNonQuery()
             Catch
                 ' Tables without colour columns get R, G and B added, defaulting to 0.
-                cmd2.CommandText = String.Format("ALTER TABLE {0} ADD R BYTE DEFAULT 0", sTab)
-                cmd2.ExecuteNonQuery()
-                cmd2.CommandText = String.Format("ALTER TABLE {0} ADD G BYTE DEFAULT 0", sTab)
-                cmd2.ExecuteNonQuery()
-                cmd2.CommandText = String.Format("ALTER TABLE {0} ADD B BYTE DEFAULT 0", sTab)
-                cmd2.ExecuteNonQuery()
-                cmd2.CommandText = String.Format("UPDATE {0} SET R={1}, G={2}, B={3} WHERE ID={4} AND tipo=0", sTab, Me.Colore.R, Me.Colore.G, Me.Colore.B, ID)
-                cmd2.ExecuteNonQuery()
+                cmd.CommandText = String.Format("ALTER TABLE {0} ADD R BYTE DEFAULT 0", sTab)
+                cmd.ExecuteNonQuery()
+                cmd.CommandText = String.Format("ALTER TABLE {0} ADD G BYTE DEFAULT 0", sTab)
+                cmd.ExecuteNonQuery()
+                cmd.CommandText = String.Format("ALTER TABLE {0} ADD B BYTE DEFAULT 0", sTab)
+                cmd.ExecuteNonQuery()
+                cmd.CommandText = String.Format("UPDATE {0} SET R={1}, G={2}, B={3} WHERE ID={4} AND tipo=0", sTab, Me.Colore.R, Me.Colore.G, Me.Colore.B, ID)
+                cmd.ExecuteNonQuery()
             End Try
         End If
     End Sub

@@ -357,9 +357,6 @@ Public Class ClsPareteBase
 
         cm.Connection = cnn
         cm.CommandText = Cmd
-
-        cm.Connection = cnn
-        cm.CommandText = Cmd
         Try
             DR = cm.ExecuteReader
         Catch ex As Exception
@@ -392,18 +389,16 @@ Public Class ClsPareteBase
     ''' </summary>
     Overridable Overloads Sub Salva(cnn As OleDbConnection, tabella As String, tabellaMat As String, ID As Integer, IDpar As Integer)
 
-        Dim Cm As OleDbCommand
-        Dim CmTemp As New OleDbCommand("", cnn)
+        Dim Cm As New OleDbCommand("", cnn)
 
         ' Only ID, IDpar and descr go into the INSERT. Every other column is set by its own
         ' UPDATE, so a table missing that column can be upgraded with ALTER TABLE and then
         ' retried.
-        CmTemp.CommandText = String.Format("INSERT INTO {0} (ID, IDpar, descr) VALUES ({1}, {2},'{3}')",
-                                           tabella,
-                                           ID,
-                                           IDpar,
-                                           Apo2(Descr))
-        Cm = CmTemp
+        Cm.CommandText = String.Format("INSERT INTO {0} (ID, IDpar, descr) VALUES ({1}, {2},'{3}')",
+                                       tabella,
+                                       ID,
+                                       IDpar,
+                                       Apo2(Descr))
         Try
             '2-tento Insert
             Cm.ExecuteNonQuery()
@@ -552,15 +547,13 @@ Public Class ClsPareteBase
 
     Overridable Overloads Sub Salva(cnn As SQLiteConnection, tabella As String, tabellaMat As String, ID As Integer, IDpar As Integer)
 
-        Dim Cm As SQLiteCommand
-        Dim CmTemp As New SQLiteCommand(cnn)
+        Dim Cm As New SQLiteCommand(cnn)
 
-        CmTemp.CommandText = String.Format("INSERT INTO {0} (ID, IDpar, descr) VALUES ({1}, {2}, '{3}')",
-                                           tabella,
-                                           ID,
-                                           IDpar,
-                                           Apo2(Descr))
-        Cm = CmTemp
+        Cm.CommandText = String.Format("INSERT INTO {0} (ID, IDpar, descr) VALUES ({1}, {2}, '{3}')",
+                                       tabella,
+                                       ID,
+                                       IDpar,
+                                       Apo2(Descr))
         Try
             '2-tento Insert
             Cm.ExecuteNonQuery()

@@ -552,7 +552,6 @@ Public NotInheritable Class ZenvozoIO
 	End Sub
 	Public Shared Sub CaricaPonti(ByVal cat As String, ByRef grd As DataGridView, ByVal sFiltro As String)
 		Dim sSQL As String = "SELECT * FROM ponti "
-		sSQL = "SELECT * FROM ponti "
 		If String.IsNullOrEmpty(cat) Then
 			' An empty category shows every bridge except the SB and RD categories.
 			sSQL &= "WHERE NOT (cat='SB' OR cat='RD')"

@@ -26,9 +26,7 @@ Public NotInheritable Class ZenvozoUtil
 	End Function
 
 	Public Function DataToOra(ByVal dt As Date, ByVal DataIni As Date) As Integer
-		Dim a As TimeSpan = dt - DataIni
-		Dim gg2 As Integer = a.Days
-		Return gg2 * 24 + dt.Hour
+		Return (dt - DataIni).Days * 24 + dt.Hour
 	End Function
 
 	Public Shared Function ValoreMassimo(ByRef vett() As Double) As Double
