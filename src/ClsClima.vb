@@ -2429,7 +2429,7 @@ Public Class ClsClima
     Public Sub CalcFC()
         'Rapporto tra 20 e la temperatura media esterna
         'nel periodo riscaldato
-        mFC = (20 - mTmeRisc) / (20 - mTprog)
+        mFC = (mTint - mTmeRisc) / (mTint - mTprog)
     End Sub
 
     Public ReadOnly Property FC As Double

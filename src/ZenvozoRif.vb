@@ -159,7 +159,7 @@ Public NotInheritable Class ZenvozoRif
         Else
             ' The data threshold is 1 without bSerr and 0 with it. For example, destUso 0 with
             ' data 1 gives 0, or 1 when bSerr is set.
-            Return Convert.ToByte(destUso = 1 And data > 1 - 1 * Convert.ToByte(bSerr) Or destUso = 0 And data > 1 - 1 * Convert.ToByte(bSerr))
+            Return Convert.ToByte(destUso = 1 And data > 1 - Convert.ToByte(bSerr) Or destUso = 0 And data > 1 - Convert.ToByte(bSerr))
         End If
         '
     End Function

@@ -16,7 +16,7 @@ Public NotInheritable Class ZenvozoUtil
 	Public Shared Function OraToData(ByVal ore As Integer) As Date
 		' Hours wrap every 365 days and are shifted by one, so 0 and 8760 both give 1 January
 		' 01:00.
-		ore = ore Mod 8760 + 1
+		ore = ore Mod ZenvozoCostanti.Nt + 1
 		OraToData = New DateTime(2015, 1, 1).AddHours(ore)
 	End Function
 
@@ -335,12 +335,12 @@ Public NotInheritable Class ZenvozoUtil
 
 	Public Shared Function UmidAss(ByVal press As Double) As Double
 		' Result in g/kg at standard pressure 101325 Pa. Example: 1000 Pa gives about 6.2 g/kg.
-		UmidAss = 622 * press / (101325 - press)
+		UmidAss = 622 * press / (ZenvozoCostanti.Patm - press)
 	End Function
 
 	Public Shared Function InvUmidAss(ByVal x As Double) As Double
 		' Inverse of UmidAss: 6.2 g/kg gives about 1000 Pa.
-		InvUmidAss = 101325 * x / (622 + x)
+		InvUmidAss = ZenvozoCostanti.Patm * x / (622 + x)
 	End Function
 
 	Public Shared Function InvPressSat(ByVal press As Double) As Double
@@ -349,7 +349,7 @@ Public NotInheritable Class ZenvozoUtil
 		Dim P0, a, b, d As Double
 		P0 = 610.5
 		' 610.5 Pa is PressSat at 0 °C, so the branch matches the one PressSat used.
-		If press < 610.5 Then
+		If press < P0 Then
 			a = 21.875
 			b = 265.5
 		Else
