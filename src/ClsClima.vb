@@ -620,12 +620,12 @@ Public Class ClsClima
         Dim lat1%, lat2%
         Dim irr1(8) As Double
         Dim irr2(8) As Double
-        Dim lMin As Integer() = {40, 42, 44}
-        Dim vMin() As (Integer, Integer) = {(38, 40), (40, 42), (42, 44), (44, 46)}
-        Dim ind = Array.FindIndex(lMin, Function(l) mLat <= l)
-        If ind = -1 Then ind = vMin.Length - 1
-        lat1 = vMin(ind).Item1
-        lat2 = vMin(ind).Item2
+        Dim limLat As Integer() = {40, 42, 44}
+        Dim coppieLat() As (Integer, Integer) = {(38, 40), (40, 42), (42, 44), (44, 46)}
+        Dim ind = Array.FindIndex(limLat, Function(l) mLat <= l)
+        If ind = -1 Then ind = coppieLat.Length - 1
+        lat1 = coppieLat(ind).Item1
+        lat2 = coppieLat(ind).Item2
 
         Dim cmd As New OleDbCommand() With {
             .Connection = mConnCli,
@@ -730,22 +730,22 @@ Public Class ClsClima
         ' The lower limit is searched downward from the January mean, stepping back once when a
         ' bin falls below the limit.
         mBinMin = CInt(mTe(1))
-        Dim res2 As Double = KbinMese(mBinMin, 1, sigma(1))
-        While res2 > limInf
+        Dim dens As Double = KbinMese(mBinMin, 1, sigma(1))
+        While dens > limInf
             mBinMin -= 1
-            res2 = KbinMese(mBinMin, 1, sigma(1))
-            If res2 < limInf Then
+            dens = KbinMese(mBinMin, 1, sigma(1))
+            If dens < limInf Then
                 mBinMin += 1
             End If
         End While
 
         ' The upper limit is searched upward from the July mean in the same way.
         mBinMax = CInt(mTe(7))
-        res2 = KbinMese(mBinMax, 7, sigma(7))
-        While res2 > limInf
+        dens = KbinMese(mBinMax, 7, sigma(7))
+        While dens > limInf
             mBinMax += 1
-            res2 = KbinMese(mBinMax, 7, sigma(7))
-            If res2 < limInf Then
+            dens = KbinMese(mBinMax, 7, sigma(7))
+            If dens < limInf Then
                 mBinMax -= 1
             End If
         End While
@@ -754,22 +754,22 @@ Public Class ClsClima
         ReDim mTbinH(12, mBinMax - mBinMin)
         ReDim mTbinW(12, mBinMax - mBinMin)
         For i% = 1 To 12
-            Dim siom As Double = 0
+            Dim somma As Double = 0
             For bin = mBinMin To mBinMax
-                res2 = KbinMese(bin, i, sigma(i))
-                ' Bins below the limit stay 0, and siom sums only the kept densities.
-                If res2 > limInf Then
-                    siom += res2
-                    mTbinH(i, bin - mBinMin) = res2 * 24 * Risc(i)
-                    mTbinW(i, bin - mBinMin) = res2 * 24 * ZenvozoUtil.GiorniMese(i)
+                dens = KbinMese(bin, i, sigma(i))
+                ' Bins below the limit stay 0, and somma sums only the kept densities.
+                If dens > limInf Then
+                    somma += dens
+                    mTbinH(i, bin - mBinMin) = dens * 24 * Risc(i)
+                    mTbinW(i, bin - mBinMin) = dens * 24 * ZenvozoUtil.GiorniMese(i)
                 End If
             Next
             ' Normalising makes each month's row sum to 24 × Risc hours for TbinH and to 24 × days
             ' in the month for TbinW. For example, 31 heated days give 744 hours. If no bin passes
-            ' the limit, siom is 0 and the whole row becomes NaN.
+            ' the limit, somma is 0 and the whole row becomes NaN.
             For bin = mBinMin To mBinMax
-                mTbinH(i, bin - mBinMin) /= siom
-                mTbinW(i, bin - mBinMin) /= siom
+                mTbinH(i, bin - mBinMin) /= somma
+                mTbinW(i, bin - mBinMin) /= somma
             Next
         Next
 
@@ -793,12 +793,12 @@ Public Class ClsClima
         Dim cmd As New OleDbCommand
         Dim dr As OleDbDataReader
         Dim lat%(), lat1%, lat2%
-        Dim lMin As Integer() = {38, 40, 42, 44}
-        Dim vMin() As (Integer, Integer) = {(36, 38), (38, 40), (40, 42), (42, 44)}
-        Dim ind = Array.FindIndex(lMin, Function(t) mLat <= t)
-        If ind = -1 Then ind = vMin.Length - 1
-        lat1 = vMin(ind).Item1
-        lat2 = vMin(ind).Item2
+        Dim limLat As Integer() = {38, 40, 42, 44}
+        Dim coppieLat() As (Integer, Integer) = {(36, 38), (38, 40), (40, 42), (42, 44)}
+        Dim ind = Array.FindIndex(limLat, Function(t) mLat <= t)
+        If ind = -1 Then ind = coppieLat.Length - 1
+        lat1 = coppieLat(ind).Item1
+        lat2 = coppieLat(ind).Item2
 
         ' The tuples hold references to the field arrays, so writing through F fills mFhor, mFov
         ' and mFfin. Fhor has angle steps 0 to 4, the others 0 to 3.
@@ -835,11 +835,11 @@ Public Class ClsClima
             Next
 
             For iindmese = 1 To 12
-                For iindr = 1 To 8
+                For iindp = 1 To 8
                     For iAng = 0 To maxind2
-                        F(iindmese, iindr, iAng) = ZenvozoUtil.Interp(mLat, lat1, lat2, latIns(iindmese, iindr, iAng), latBase(iindmese, iindr, iAng))
+                        F(iindmese, iindp, iAng) = ZenvozoUtil.Interp(mLat, lat1, lat2, latIns(iindmese, iindp, iAng), latBase(iindmese, iindp, iAng))
                     Next
-                Next iindr
+                Next iindp
             Next iindmese
         Next tab
 
@@ -1271,7 +1271,7 @@ Public Class ClsClima
             cmd.Parameters.AddWithValue("@sigla", mSiglaRif)
             dr = cmd.ExecuteReader
             dr.Read()
-            Dim ID As Integer = CInt(dr.Item("ID"))
+            Dim IDp As Integer = CInt(dr.Item("ID"))
 
             'formato legge10
             'solo per la provincia di riferimento legge i dati richiesti
@@ -1300,9 +1300,9 @@ Public Class ClsClima
                 'chiusura reader
                 dr.Close()
 
-                LeggiTempPress(ID)
+                LeggiTempPress(IDp)
 
-                LeggiIrr(ID, mIrr)
+                LeggiIrr(IDp, mIrr)
 
                 CalcGG()
                 CalcT()
@@ -1321,7 +1321,7 @@ Public Class ClsClima
                 'chiusura reader
                 dr.Close()
 
-                LeggiIrr(ID, mIrrProv2)
+                LeggiIrr(IDp, mIrrProv2)
                 mIrrDiff.CopyTo(mIrrDiffProv2, 0)
             End If
             CalcIrr()
@@ -1345,45 +1345,45 @@ Public Class ClsClima
 
 
         'Read OmegaTab
-        Dim vMin As Integer
-        Dim omegaA As Double, omegaS As Double
-        vMin = CInt(Math.Round(latit, 0))
+        Dim latArr As Integer
+        Dim omega1 As Double, omega2 As Double
+        latArr = CInt(Math.Round(latit, 0))
 
-        Dim vMinLat1%, vMinLat2%
-        If latit < vMin Then
-            vMinLat1 = vMin - 1
-            vMinLat2 = vMin
+        Dim lat1%, lat2%
+        If latit < latArr Then
+            lat1 = latArr - 1
+            lat2 = latArr
         Else
-            vMinLat1 = vMin
-            vMinLat2 = vMin + 1
+            lat1 = latArr
+            lat2 = latArr + 1
         End If
-        If vMinLat1 < 37 Then
-            vMinLat1 = 37
-            vMinLat2 = 38
+        If lat1 < 37 Then
+            lat1 = 37
+            lat2 = 38
         End If
-        If vMinLat2 > 47 Then
-            vMinLat2 = 47
-            vMinLat1 = 46
+        If lat2 > 47 Then
+            lat2 = 47
+            lat1 = 46
         End If
 
 
-        Dim cmd As New OleDbCommand(String.Format("SELECT * FROM omegaS WHERE lat={0}", vMinLat1), mConnCli)
-        Dim drA As OleDbDataReader = cmd.ExecuteReader
-        drA.Read()
+        Dim cmd As New OleDbCommand(String.Format("SELECT * FROM omegaS WHERE lat={0}", lat1), mConnCli)
+        Dim dr1 As OleDbDataReader = cmd.ExecuteReader
+        dr1.Read()
 
-        Dim cmds As New OleDbCommand(String.Format("SELECT * FROM omegaS WHERE lat={0}", vMinLat2), mConnCli)
-        Dim drS As OleDbDataReader = cmds.ExecuteReader
+        Dim cmd2 As New OleDbCommand(String.Format("SELECT * FROM omegaS WHERE lat={0}", lat2), mConnCli)
+        Dim dr2 As OleDbDataReader = cmd2.ExecuteReader
 
-        drS.Read()
+        dr2.Read()
 
         For iind = 1 To 12
-            omegaA = CDbl(drA(iind))
-            omegaS = CDbl(drS(iind))
-            mOmegaSol(iind) = ZenvozoUtil.Interp(latit, vMinLat1, vMinLat2, omegaA, omegaS) * Math.PI / 180
+            omega1 = CDbl(dr1(iind))
+            omega2 = CDbl(dr2(iind))
+            mOmegaSol(iind) = ZenvozoUtil.Interp(latit, lat1, lat2, omega1, omega2) * Math.PI / 180
         Next
 
-        drA.Close()
-        drS.Close()
+        dr1.Close()
+        dr2.Close()
     End Sub
 
     ''' <summary>
@@ -1397,7 +1397,7 @@ Public Class ClsClima
 
         Dim Aq1 As Double, Aq2 As Double, Aq3 As Double, w1 As Double, w2 As Double
 
-        Dim Lat As Double = mLat * Math.PI / 180
+        Dim latRad As Double = mLat * Math.PI / 180
 
         Dim irrGiorno(12) As Double
 
@@ -1409,14 +1409,14 @@ Public Class ClsClima
 
         ' These are the surface terms of the incidence cosine. Once multiplied by the declination
         ' terms below they give cos θ = a + b cos ω + c sin ω.
-        d = Math.Sin(Lat) * Math.Cos(beta) - Math.Cos(Lat) * Math.Sin(beta) * Math.Cos(gamma)
-        e = Math.Cos(Lat) * Math.Cos(beta) + Math.Sin(Lat) * Math.Sin(beta) * Math.Cos(gamma)
+        d = Math.Sin(latRad) * Math.Cos(beta) - Math.Cos(latRad) * Math.Sin(beta) * Math.Cos(gamma)
+        e = Math.Cos(latRad) * Math.Cos(beta) + Math.Sin(latRad) * Math.Sin(beta) * Math.Cos(gamma)
         f = Math.Sin(beta) * Math.Sin(gamma)
 
         For i = 1 To 12
 
-            g = Math.Sin(mDeltaSol(i)) * Math.Sin(Lat)
-            h = Math.Cos(mDeltaSol(i)) * Math.Cos(Lat)
+            g = Math.Sin(mDeltaSol(i)) * Math.Sin(latRad)
+            h = Math.Cos(mDeltaSol(i)) * Math.Cos(latRad)
             ' Integral of the horizontal-surface term over the day, from sunrise -ωs to sunset ωs.
             Wtot = 2 * (g * mOmegaSol(i) + h * Math.Sin(mOmegaSol(i)))
             a = Math.Sin(mDeltaSol(i)) * d
@@ -1572,7 +1572,7 @@ Public Class ClsClima
             mProv = dr.Item("prov").ToString
             mRegione = dr.Item("reg").ToString
 
-            Dim ID As Integer = CInt(dr.Item("ID"))
+            Dim IDp As Integer = CInt(dr.Item("ID"))
 
             mAltRifProg = CDbl(dr.Item("alt"))
 
@@ -1630,20 +1630,20 @@ Public Class ClsClima
             'chiusura reader
             dr.Close()
 
-            LeggiTempPress(ID)
+            LeggiTempPress(IDp)
 
             'legge le irradianze mensili divise per orientazioni
             If mIndNorma = 0 Then
-                LeggiIrr(ID, mIrrProv1)
+                LeggiIrr(IDp, mIrrProv1)
                 mIrrDiff.CopyTo(mIrrDiffProv1, 0)
             Else
-                LeggiIrr(ID, mIrr)
+                LeggiIrr(IDp, mIrr)
             End If
 
 
             cmd.Parameters.Clear()
             ' Columns 2 to 13 are months 1 to 12.
-            cmd.CommandText = String.Format("SELECT * FROM deltaT WHERE ID={0}", ID)
+            cmd.CommandText = String.Format("SELECT * FROM deltaT WHERE ID={0}", IDp)
             dr = cmd.ExecuteReader
             dr.Read()
             For iind = 1 To 12
@@ -2275,8 +2275,8 @@ Public Class ClsClima
 
         Dim gRif1 As Integer
         Dim gRif2 As Integer
-        Dim Iin(1, 1) As Double
-        Dim iab(1, 1) As Double
+        Dim tabFA(1, 1) As Double
+        Dim tabFV(1, 1) As Double
 
         ' Adds 1.82 degree-days per metre above the commune. A commune at 200 m with 2000 GG,
         ' computed at 300 m, gives 2182.
@@ -2321,8 +2321,8 @@ Public Class ClsClima
                 mRisc(mese) = Math.Max(0, (fineMese - inizioEffettivo).Days + 1)
             Next
 
-            Dim mesiRegioni = {3, 4} ' Marzo, Aprile
-            For Each mese As Integer In mesiRegioni
+            Dim mesiFineRiscaldamento = {3, 4} ' Marzo, Aprile
+            For Each mese As Integer In mesiFineRiscaldamento
                 ' Days are counted up to the season end. An end on 15 April gives all of March and
                 ' 15 days of April. An end on 31 March gives 0 days in April.
                 Dim inizioMese As Date = New Date(dataFinale.Year, mese, 1)
@@ -2344,8 +2344,8 @@ Public Class ClsClima
 
             For Irig = 0 To 1
                 For Icol = 0 To 1
-                    Iin(Irig, Icol) = zone(mZc).Item3(Irig, Icol)
-                    iab(Irig, Icol) = zone(mZc).Item4(Irig, Icol)
+                    tabFA(Irig, Icol) = zone(mZc).Item3(Irig, Icol)
+                    tabFV(Irig, Icol) = zone(mZc).Item4(Irig, Icol)
                 Next
             Next
 
@@ -2355,10 +2355,10 @@ Public Class ClsClima
 
         End If
 
-        mFAmin = ZenvozoUtil.Interp(mGG, gRif1, gRif2, Iin(0, 0), Iin(0, 1))
-        mFAmax = ZenvozoUtil.Interp(mGG, gRif1, gRif2, Iin(1, 0), Iin(1, 1))
-        mFVmin = ZenvozoUtil.Interp(mGG, gRif1, gRif2, iab(0, 0), iab(0, 1))
-        mFVmax = ZenvozoUtil.Interp(mGG, gRif1, gRif2, iab(1, 0), iab(1, 1))
+        mFAmin = ZenvozoUtil.Interp(mGG, gRif1, gRif2, tabFA(0, 0), tabFA(0, 1))
+        mFAmax = ZenvozoUtil.Interp(mGG, gRif1, gRif2, tabFA(1, 0), tabFA(1, 1))
+        mFVmin = ZenvozoUtil.Interp(mGG, gRif1, gRif2, tabFV(0, 0), tabFV(0, 1))
+        mFVmax = ZenvozoUtil.Interp(mGG, gRif1, gRif2, tabFV(1, 0), tabFV(1, 1))
 
     End Sub
 
@@ -2611,10 +2611,10 @@ Public Class ClsClima
         F = New Double() {0, 0.87, 0.92, 0.96, 0.99, 1, 0.98, 0.93, 0.84, 0.71, 0.56, 0.39, 0.23, 0.11, 0.03, 0, 0.03, 0.1, 0.21, 0.34, 0.47, 0.58, 0.68, 0.76, 0.82}
 
         'N.B. vettore parte da Index 1 quindi Dim d 1 a 12
-        Dim n As Double() = New Double() {-20.9, -12.61, -2.04, 9.48, 18.67, 23.04, 21.35, 13.99, 3.34, -8.22, -18.04, -22.84}
+        Dim declGradi As Double() = New Double() {-20.9, -12.61, -2.04, 9.48, 18.67, 23.04, 21.35, 13.99, 3.34, -8.22, -18.04, -22.84}
         ' Monthly solar declination, given in degrees and stored in radians at indices 1 to 12.
         For i = 0 To 11
-            mDeltaSol(i + 1) = n(i) / 180 * Math.PI
+            mDeltaSol(i + 1) = declGradi(i) / 180 * Math.PI
         Next
 
 
