@@ -24,7 +24,7 @@ Public Class ClsFinestra
     ''' </summary>
     Private mQ As Double = 1
     Private mIndQ As Byte
-    Private _bCalcU As Boolean = False
+    Private mBcalcU As Boolean = False
 #End Region
 #Region "Componenti finestra"
     'Variabili private
@@ -393,7 +393,7 @@ Public Class ClsFinestra
     End Property
 
     Public Sub SetUcalc()
-        _bCalcU = True 'Stante questo valore il valore si calcolerà in automatico chiamando Uw
+        mBcalcU = True 'Stante questo valore il valore si calcolerà in automatico chiamando Uw
     End Sub
 #End Region
 #Region "   -  H a n d l e r s"
@@ -448,16 +448,16 @@ Public Class ClsFinestra
         If Trasp.NrVetri < 2 Then
             GiuntoTrasp.Psi = 0
         Else
-            Dim Ialte As Integer = 0
-            If Trasp(1).epsInt <= 0.8 Then Ialte += 1
+            Dim nBassoEm As Integer = 0
+            If Trasp(1).epsInt <= 0.8 Then nBassoEm += 1
             For i As Integer = 2 To Trasp.NrVetri
                 If i = Trasp.NrVetri Then
-                    If Trasp(i).epsEst <= 0.8 Then Ialte += 1
+                    If Trasp(i).epsEst <= 0.8 Then nBassoEm += 1
                 Else
-                    If Trasp(i).epsInt <= 0.8 Or Trasp(i).epsEst <= 0.8 Then Ialte += 1
+                    If Trasp(i).epsInt <= 0.8 Or Trasp(i).epsEst <= 0.8 Then nBassoEm += 1
                 End If
             Next
-            If Trasp.NrVetri - Ialte > 1 Then
+            If Trasp.NrVetri - nBassoEm > 1 Then
                 Select Case Telaio.IndMat
                     Case 6
                         GiuntoTrasp.Psi = If(GiuntoTrasp.BMiglio = 1, 0.01, 0.02)
@@ -555,21 +555,21 @@ Public Class ClsFinestra
     Public Property U() As Double
         Get
             ' U is recomputed lazily, only when flagged, and the flag is cleared afterwards.
-            If _bCalcU Then CalcU() : _bCalcU = False
+            If mBcalcU Then CalcU() : mBcalcU = False
             Return mU
         End Get
         Set(value As Double)
             ' An explicit U clears the flag, so it is kept until a component or the area raises
             ' SetUcalc. Assigning the same value leaves the flag as it was.
-            If mU <> value Then mU = value : _bCalcU = False
+            If mU <> value Then mU = value : mBcalcU = False
         End Set
     End Property
     Public Property BcalcU() As Boolean
         Get
-            Return _bCalcU
+            Return mBcalcU
         End Get
         Set(ByVal Value As Boolean)
-            _bCalcU = Value
+            mBcalcU = Value
         End Set
     End Property
 
@@ -620,16 +620,16 @@ Public Class ClsFinestra
         ' radiation. Exp(a*Log(p)) is p^a; the p > 0 test avoids Log(0). Example with angSole 0:
         ' ff1 = 1, and Idiff 100, Idir 300 give (80 + 300) / 400 = 0.95. If Idiff + Idir is 0 the
         ' result is NaN.
-        Dim _gn As Double = 0.8
-        Dim pendIndQ As Double = angSole / 90
-        Dim ff1 As Double = 1 - 0.25 / Q * pendIndQ * pendIndQ
-        If pendIndQ > 0 Then
-            ff1 += -8 * Math.Exp((5.2 + 0.7 * Q) * Math.Log(pendIndQ)) + (7 + 0.25 / Q) * Math.Exp((5.26 + 0.06 * Trasp.NrVetri + (0.73 + 0.04 * Trasp.NrVetri) * Q) * Math.Log(pendIndQ))
+        Dim ffDiff As Double = 0.8
+        Dim p As Double = angSole / 90
+        Dim ff1 As Double = 1 - 0.25 / Q * p * p
+        If p > 0 Then
+            ff1 += -8 * Math.Exp((5.2 + 0.7 * Q) * Math.Log(p)) + (7 + 0.25 / Q) * Math.Exp((5.26 + 0.06 * Trasp.NrVetri + (0.73 + 0.04 * Trasp.NrVetri) * Q) * Math.Log(p))
         End If
         ' Large angles can drive the polynomial negative, so it is clamped to 0.
         If ff1 < 0 Then ff1 = 0
 
-        Return (_gn * Idiff + ff1 * Idir) / (Idiff + Idir)
+        Return (ffDiff * Idiff + ff1 * Idir) / (Idiff + Idir)
     End Function
 
     Public Function AsolEst(ByVal indOrient As Integer) As Double
@@ -714,7 +714,7 @@ Public Class ClsFinestra
         'Importa solo a salvataggio avvenuto (ContextMenu sullo struttDB) 
         prgImporta.Maximum = grdImp.Rows.Count
         prgImporta.Value = 0
-        Dim l As New ObjectModel.ObservableCollection(Of ClsInvolucro)
+        Dim lista As New ObjectModel.ObservableCollection(Of ClsInvolucro)
         For r As Integer = 0 To grdImp.Rows.Count - 1
             ' The progress bar advances for every row. Only rows whose column 0 is checked are
             ' loaded, through the Apri overload matching the command's provider.
@@ -728,10 +728,10 @@ Public Class ClsFinestra
                 Else
                     fin.Apri(CType(cmd.Connection, SQLiteConnection), ID)
                 End If
-                l.Add(fin)
+                lista.Add(fin)
             End If
         Next
-        Return l
+        Return lista
     End Function
 #End Region
 #Region "   -  I O"
@@ -843,21 +843,21 @@ Public Class ClsFinestra
         End Try
         ' The stored U is used as loaded; it is recomputed only after a component or the area
         ' raises the flag.
-        _bCalcU = False
+        mBcalcU = False
     End Sub
     ''' <summary>
     ''' If neither the ID nor the IDfin query works, the method returns leaving Nr unchanged.
     ''' </summary>
     Public Overrides Sub ApriOrient(ByVal cnn As OleDbConnection, ByVal ID As Integer)
         'Apri le orientazioni della finestra
-        Dim cmd0 As New OleDbCommand(String.Format("SELECT * FROM finOrient WHERE ID={0} ORDER BY orient", ID), cnn)
+        Dim cmd As New OleDbCommand(String.Format("SELECT * FROM finOrient WHERE ID={0} ORDER BY orient", ID), cnn)
         Dim DRorient As OleDbDataReader
         Try
-            DRorient = cmd0.ExecuteReader
+            DRorient = cmd.ExecuteReader
         Catch ex As Exception
             Try
-                cmd0.CommandText = String.Format("SELECT * FROM finOrient WHERE IDfin={0} ORDER BY orient", ID)
-                DRorient = cmd0.ExecuteReader
+                cmd.CommandText = String.Format("SELECT * FROM finOrient WHERE IDfin={0} ORDER BY orient", ID)
+                DRorient = cmd.ExecuteReader
             Catch
                 Exit Sub
             End Try
@@ -871,14 +871,14 @@ Public Class ClsFinestra
     End Sub
     Public Overrides Sub ApriOrient(ByVal cnn As SQLiteConnection, ByVal ID As Integer)
         'Apri le orientazioni della finestra
-        Dim cmd0 As New SQLiteCommand(String.Format("SELECT * FROM finOrient WHERE ID={0} ORDER BY orient", ID), cnn)
+        Dim cmd As New SQLiteCommand(String.Format("SELECT * FROM finOrient WHERE ID={0} ORDER BY orient", ID), cnn)
         Dim DRorient As SQLiteDataReader
         Try
-            DRorient = cmd0.ExecuteReader
+            DRorient = cmd.ExecuteReader
         Catch ex As Exception
             ' Unlike the OLE DB version, a second failure here propagates.
-            cmd0.CommandText = cmd0.CommandText.Replace("ID", "IDfin")
-            DRorient = cmd0.ExecuteReader
+            cmd.CommandText = cmd.CommandText.Replace("ID", "IDfin")
+            DRorient = cmd.ExecuteReader
         End Try
 
 
@@ -1051,8 +1051,8 @@ Public Class ClsFinestra
     ''' INSERT.
     ''' </summary>
     Public Overrides Sub Salva(ByVal cnn As OleDbConnection, ByVal ID As Integer)
-        Dim cmdT As OleDbTransaction = cnn.BeginTransaction
-        Dim cmd As New OleDbCommand("", cnn, cmdT)
+        Dim tr As OleDbTransaction = cnn.BeginTransaction
+        Dim cmd As New OleDbCommand("", cnn, tr)
         cmd.CommandText = "INSERT INTO finestre (ID, Descr, Area, Ff, U, Eps, TipoDato, " &
             "IndSpess, IndEps, IndGas, IndQ, Q, Tipo, opa, Lw, Hw, Lg, Hg, Hg2) VALUES " &
             "(@ID, @descr, @area, @Ff, @U, @eps, @tipoDato, " &
@@ -1080,10 +1080,10 @@ Public Class ClsFinestra
             Try
                 cmd.ExecuteNonQuery()
             Catch
-                cmdT.Rollback()
+                tr.Rollback()
                 Throw
             End Try
-            cmdT.Commit()
+            tr.Commit()
             Telaio.Salva(cnn, ID)
             If BOpa < 2 Then
                 Trasp.Salva(cnn, ID)
@@ -1177,7 +1177,7 @@ Public Class ClsFinestra
 
     Public Overrides Sub CreaTab(ByVal cnn As SQLiteConnection)
         ' Q defaults to 1, the value the Q getter reads as "take it from the indQ table".
-        Dim c0 As String = _
+        Dim strsql As String = _
         "CREATE TABLE finestre (" & vbCrLf &
         "        ID INT DEFAULT 0," & vbCrLf &
         "        descr VARCHAR(255)," & vbCrLf &
@@ -1198,7 +1198,7 @@ Public Class ClsFinestra
         "        Hg2 DOUBLE DEFAULT 0," & vbCrLf & vbCrLf &
         "        indQ TINYINT DEFAULT 0," & vbCrLf &
         "        Q DOUBLE DEFAULT 1)"
-        Dim cmd As New SQLiteCommand(c0, cnn)
+        Dim cmd As New SQLiteCommand(strsql, cnn)
         cmd.ExecuteNonQuery()
         Telaio.CreaTab(cnn)
         Trasp.CreaTab(cnn)
