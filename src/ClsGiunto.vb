@@ -383,8 +383,8 @@ Public Class ClsGiunto
 
         Try
             cmd.ExecuteNonQuery()
-        Catch exa As Exception
-            With exa
+        Catch ex As Exception
+            With ex
                 ' A missing table is created and the INSERT is retried. Any other error is treated
                 ' as an old key column name: the column is renamed to ID and the INSERT retried.
                 ' A failed rename is passed over; a failed retry reaches the caller.
@@ -441,8 +441,8 @@ Public Class ClsGiunto
         Dim cmd As New SQLiteCommand(CMDText, cnn)
         Try
             cmd.ExecuteNonQuery()
-        Catch exa As Exception
-            With exa
+        Catch ex As Exception
+            With ex
                 If .Message Like "*no such table*" Then
                     ' A missing table is created empty, so there is nothing to delete.
                     CreaTab(cnn, stab)

@@ -993,7 +993,7 @@ Public Class ClsPareteBase
     ''' </summary>
     Sub EvidenziaStrato(g As Graphics, indice As Integer, larghezza As Integer, altezza As Integer)
         Dim yiniz As Single
-        Dim spesMtr As Single
+        Dim percStrato As Single
 
         If indice >= 0 AndAlso indice < materiali.Count Then
             Dim rectEvid As RectangleF
@@ -1005,11 +1005,11 @@ Public Class ClsPareteBase
                 For i = 0 To indice - 1
                     yiniz += materiali(i).Spess
                 Next
-                spesMtr = materiali(indice).Spess / spesTot
+                percStrato = materiali(indice).Spess / spesTot
                 Select Case Orient
                     Case OrientazInvolucro.Verticale, OrientazInvolucro.VerticaleFlip
                         Dim h_disp = altezza - ZenvozoCostanti.MARGIN_TOP - ZenvozoCostanti.MARGIN_BOTTOM
-                        Dim h_lay = spesMtr * h_disp
+                        Dim h_lay = percStrato * h_disp
                         rectEvid = New RectangleF(ZenvozoCostanti.MARGIN_LEFT _
                                                   , ZenvozoCostanti.MARGIN_TOP + yiniz * h_disp / spesTot _
                                                   , larghezza - ZenvozoCostanti.MARGIN_LEFT - ZenvozoCostanti.MARGIN_RIGHT _
@@ -1018,7 +1018,7 @@ Public Class ClsPareteBase
                     Case OrientazInvolucro.VerticaleInt
                         'inserito 1-8-23
                         Dim h_disp = altezza - ZenvozoCostanti.MARGIN_TOP - ZenvozoCostanti.MARGIN_BOTTOM
-                        Dim h_lay = spesMtr * h_disp
+                        Dim h_lay = percStrato * h_disp
                         rectEvid = New RectangleF(ZenvozoCostanti.MARGIN_LEFT _
                                                   , altezza - ZenvozoCostanti.MARGIN_BOTTOM - yiniz * h_disp / spesTot - h_lay _
                                                   , larghezza - ZenvozoCostanti.MARGIN_LEFT - ZenvozoCostanti.MARGIN_RIGHT _
@@ -1028,7 +1028,7 @@ Public Class ClsPareteBase
                     Case Is > 0
                         'inserito 30-7-23, se manca diseganava con orient verticale
                         Dim l_disp = larghezza - ZenvozoCostanti.MARGIN_LEFT - ZenvozoCostanti.MARGIN_RIGHT
-                        Dim l_lay = spesMtr * l_disp
+                        Dim l_lay = percStrato * l_disp
 
                         rectEvid = New RectangleF(ZenvozoCostanti.MARGIN_LEFT + yiniz * l_disp / spesTot _
                                                   , ZenvozoCostanti.MARGIN_TOP _

@@ -76,7 +76,7 @@ Public Class ClsPareteLeto
     Public Overrides Function Importa(ByRef cmd As IDbCommand, ByRef grdImp As System.Windows.Forms.DataGridView, ByRef prgImporta As ProgressBar, Optional cli As ClsClima = Nothing, Optional bMisInt As Byte = 0) As IEnumerable(Of ClsInvolucro)
         prgImporta.Maximum = grdImp.Rows.Count
         prgImporta.Value = 0
-        Dim flds = New ObservableCollection(Of ClsPareteLeto)
+        Dim pareti = New ObservableCollection(Of ClsPareteLeto)
         For i As Integer = 0 To grdImp.Rows.Count - 1
             prgImporta.Value += 1
             If grdImp.Rows(i).Cells(0).Value Then
@@ -87,10 +87,10 @@ Public Class ClsPareteLeto
                 Else
                     par.Apri(CType(cmd.Connection, SQLite.SQLiteConnection), "pareti", "paretiMat", 0, idPar, "")
                 End If
-                flds.Add(par)
+                pareti.Add(par)
             End If
         Next
-        Return flds
+        Return pareti
 
     End Function
 
@@ -296,44 +296,44 @@ Public Class ClsPareteLeto
     ''' swallowed.
     ''' </summary>
     Public Overrides Sub ApriOrient(cnn As OleDb.OleDbConnection, ID As Integer)
-        Dim tmp As OleDb.OleDbDataReader
+        Dim dr As OleDb.OleDbDataReader
         Dim cmd As New OleDb.OleDbCommand(String.Format("SELECT * FROM parOrient WHERE IDpar={0} ORDER BY orient", ID), cnn)
         Try
-            tmp = cmd.ExecuteReader()
-            If tmp.HasRows = False Then tmp.Close() : Exit Sub
+            dr = cmd.ExecuteReader()
+            If dr.HasRows = False Then dr.Close() : Exit Sub
             mArea = 0
-            While tmp.Read()
-                ApriOrient(tmp)
+            While dr.Read()
+                ApriOrient(dr)
             End While
-            tmp.Close()
+            dr.Close()
         Catch
 
         End Try
     End Sub
     Public Overrides Sub ApriOrient(ByVal cnn As SQLite.SQLiteConnection, ID As Integer)
-        Dim tmp As SQLite.SQLiteDataReader
+        Dim dr As SQLite.SQLiteDataReader
         ' Outside the Try, so an error loading shadows reaches the caller before any area is read.
         Ombre.Apri(cnn, ID)
         Dim j As Integer
         With New SQLite.SQLiteCommand(String.Format("SELECT * FROM parOrient WHERE IDpar={0} ORDER BY orient", ID), cnn)
             Try
-                tmp = .ExecuteReader
-                If Not tmp Is Nothing Then
+                dr = .ExecuteReader
+                If Not dr Is Nothing Then
                     j = 0
                     mArea = 0
                     ' Slots are filled by row position, not by the orient column. Slot j gets the
                     ' j-th row in orient order, so a gap in the stored orient values shifts later
                     ' areas to lower slots. A row whose area cannot be read leaves its slot
                     ' unchanged but still advances j.
-                    While tmp.Read
+                    While dr.Read
                         Try
-                            mAreeOrient(j) = tmp("area")
+                            mAreeOrient(j) = dr("area")
                             mArea += mAreeOrient(j)
                         Catch
                         End Try
                         j += 1
                     End While
-                    tmp.Close()
+                    dr.Close()
                 End If
             Catch
 
