@@ -343,12 +343,12 @@ Public NotInheritable Class ZenvozoIO
 			Do While rec.Read
 				Try
 					' A value that cannot be converted, such as DBNull, skips its row only.
-					Dim sval As Double = CDbl(rec.Item(colOrig))
-					If sval > 0 Then
+					Dim valore As Double = CDbl(rec.Item(colOrig))
+					If valore > 0 Then
 						Dim IDtabVal As Integer = CInt(rec.Item(IDtab))
 						com1.CommandText = String.Format("UPDATE {0} SET {1}={2} WHERE {3}={4}",
 														tabella, colDest,
-													   ZenvozoUtil.VirgPunto(sval.ToString), IDtab, IDtabVal)
+													   ZenvozoUtil.VirgPunto(valore.ToString), IDtab, IDtabVal)
 						com1.ExecuteNonQuery()
 					End If
 				Catch

@@ -56,12 +56,12 @@ Public NotInheritable Class ZenvozoRif
     '
     Public Shared Function Urif(ByVal orient As Int32, ByVal ZC As String, ByVal bColAnno As Byte) As Double
         '
-        Dim b As Byte = bColAnno
+        Dim col As Byte = bColAnno
         ' Only columns 0 and 1 exist, so period 2 shares column 1. A zone sorting before "A"
         ' returns 0, and zones past "F" have no row.
-        If (b = 2) Then b = 1
+        If (col = 2) Then col = 1
         '
-        If Asc(ZC) - Asc("A"c) >= 0 Then Return mUrif(orient)(Asc(ZC) - Asc("A"c), b)
+        If Asc(ZC) - Asc("A"c) >= 0 Then Return mUrif(orient)(Asc(ZC) - Asc("A"c), col)
         '
         Return 0
         '
@@ -69,11 +69,11 @@ Public NotInheritable Class ZenvozoRif
     '
     Public Shared Function Ulim(ByVal orient As Int32, ByVal ZC As String, ByVal bColAnno As Byte) As Double
         '
-        Dim b As Byte = bColAnno
+        Dim col As Byte = bColAnno
         ' Same period folding and zone rule as Urif.
-        If (b = 2) Then b = 1
+        If (col = 2) Then col = 1
         '
-        If Asc(ZC) - Asc("A"c) >= 0 Then Return mUlim(orient)(Asc(ZC) - Asc("A"c), b)
+        If Asc(ZC) - Asc("A"c) >= 0 Then Return mUlim(orient)(Asc(ZC) - Asc("A"c), col)
         '
         Return 0
         '
@@ -81,11 +81,11 @@ Public NotInheritable Class ZenvozoRif
     '
     Public Shared Function Udetr(ByVal orient As Int32, ByVal ZC As String, ByVal bColAnno As Byte) As Double
         '
-        Dim b As Byte = bColAnno
+        Dim col As Byte = bColAnno
         ' Same period folding and zone rule as Urif.
-        If (b = 2) Then b = 1
+        If (col = 2) Then col = 1
         '
-        If Asc(ZC) - Asc("A"c) >= 0 Then Return mUdetr(orient)(Asc(ZC) - Asc("A"c), b)
+        If Asc(ZC) - Asc("A"c) >= 0 Then Return mUdetr(orient)(Asc(ZC) - Asc("A"c), col)
         '
         Return 0
         '

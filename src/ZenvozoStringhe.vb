@@ -97,9 +97,9 @@ Public NotInheritable Class ZenvozoStringhe
 							  ' never counts as a duplicate.
 							  Return collection.Any(Function(el)
 														' Se l'elemento ha una proprietà 'Descr', usala per il confronto
-														Dim t As PropertyInfo = el.GetType().GetProperty("Descr")
-														If t IsNot Nothing Then
-															Return n.Equals(CStr(t.GetValue(el)))
+														Dim prop As PropertyInfo = el.GetType().GetProperty("Descr")
+														If prop IsNot Nothing Then
+															Return n.Equals(CStr(prop.GetValue(el)))
 														Else
 															' Altrimenti usa ToString() come fallback
 															Return n.Equals(el.ToString())

@@ -190,8 +190,8 @@ Public NotInheritable Class ZenvozoUtil
 		For j = 1 To P
 			For i = 1 To j
 				C(j, i) = 0
-				For A = 1 To M
-					C(j, i) += X(A, j) * X(A, i)
+				For k = 1 To M
+					C(j, i) += X(k, j) * X(k, i)
 				Next
 				' XᵀX is symmetric, so only the lower half is computed and mirrored.
 				C(i, j) = C(j, i)
